@@ -221,6 +221,16 @@ Partial Module ACQUIRE
         gDataArray(SPCNum, 0) = gTemparray(0)
     End Sub
     ''' <summary>
+    ''' One scan into slot SPCNum, which becomes the current slot. The spectrum counts as valid
+    ''' even after a bad connection: NextScan reads gnBadConnection and gFlattopped afterwards.
+    ''' </summary>
+    Sub GetSpectralData(ByVal SPCNum As Int16)
+        gnSPCNum = SPCNum
+        MMSPCAcqire(gnSPCNum)
+        CheckLightLevel()
+        gnValidSpectra = -1
+    End Sub
+    ''' <summary>
     ''' Scans into slot 0 and clears overlays. On success it checks saturation and battery, computes
     ''' indices and autosaves.
     ''' </summary>

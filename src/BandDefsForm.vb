@@ -23,7 +23,7 @@ Friend Class BandDefsForm
             System.Windows.Forms.Cursor.Current = Cursors.Default
             I = Me.Left + btnBandsOK.Left + 10
             J = Me.Top + btnBandsOK.Bottom + 10
-            SetCursorPos(I, J)
+            Bitsy.SetCursorPos(I, J)
         End With
     End Sub
 #End Region 

@@ -656,13 +656,13 @@ Module FILEUTIL
             gAutoScanDelay = 4
         End If
         If gColorOf.Text = 0 Then
-            gColorOf.Text = vbBlack
+            gColorOf.Text = gkBLACK
         End If
         If gColorOf.CHART_Lines = 0 Then
             gColorOf.CHART_Lines = &H7F7F7F
         End If
         If gColorOf.Curve = 0 Then
-            gColorOf.Curve = vbBlue
+            gColorOf.Curve = gkBLUE
         End If
         I = gColorOf.Text
 

@@ -33,6 +33,7 @@ Module [GLOBAL]
     End Enum
 	' API calls to event object.
 	Public gEventHandle As IntPtr
+	Public Const ERROR_ALREADY_EXISTS As Integer = 183
 
 	' UniSpec Application path and filename, and main file path
 	Public Const gstrAppName As String = "UniSpec Single Channel NETCF"
@@ -107,6 +108,36 @@ Module [GLOBAL]
 	Public Const gkReflectanceSpectra As Short = 1
 	Public Const gkRawSpectra As Short = 2
 	Public Const gkReferenceSpectra As Short = 3
+
+	' Slot roles by name, as the charts use them. Slot 2 holds File2 of the file maths, whose
+	' type names the processed result.
+	Public Enum eSPC
+		Integral = 2
+		DarkCurrent = gkDarkSPCNum
+		Reference = gkRefSPCNum
+		RatioIndex = gkRatioSPCNum
+		NormalIndex = gkNormDiffSPCNum
+		ExperimentalIndex = gkExperimentalSPCNum
+		DerivativeIndex = gkDerivativeSPCNum
+		IntegrateIndex = gkIntegralSPCNum
+		AverageIndex = gkAverageSPCNum
+		DiagnosticsIndex = gkDiagnosticsSPCNum
+	End Enum
+	Public Enum eProcessingType
+		eReflec = gkReflectanceSpectra
+		eRawData = gkRawSpectra
+	End Enum
+
+	' File maths: the data types of the two files and the slots ProcessMathFiles reads them from.
+	Public Enum EUnISpec_DATATYPE
+		eRefl = gkReflectanceSpectra
+		eRaw = gkRawSpectra
+		eRef = gkReferenceSpectra
+	End Enum
+	Public Enum EUnISpec_DATASET
+		eData2 = 1
+		eData3 = 2
+	End Enum
 
 	Public gTemparray() As Integer
 

@@ -131,7 +131,7 @@ Public Class MDIForm1
         Try
             ' Data and log files live beside the executable. If that path cannot be read, the
             ' fixed flash-disk folder is used instead.
-            gstrAppPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase().ToString)
+            gstrAppPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
 
         Catch e As Exception
             gstrAppPath = "\FlashFX Disk\DalvoDorCfv1_2"

@@ -35,7 +35,7 @@ Public Class MeasurePrefsDlg
     Private Sub cbxView_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbxView.SelectedIndexChanged
 
         Dim Combo As ComboBox = CType(sender, ComboBox)
-        Dim activeViewItem As GLOBAL.YScaleStructure = CType(Combo.SelectedItem, GLOBAL.YScaleStructure)
+        Dim activeViewItem As [GLOBAL].YScaleStructure = CType(Combo.SelectedItem, [GLOBAL].YScaleStructure)
 
         ' Setting Text raises the TextChanged handlers, which write the parsed value back into the
         ' same view item.
@@ -59,7 +59,7 @@ Public Class MeasurePrefsDlg
 
         Dim Combo As ComboBox = CType(sender, ComboBox)
         Dim newSelectedIndex As Integer = Combo.SelectedIndex
-        Dim activeViewItem As GLOBAL.YScaleStructure = CType(Me.cbxView.SelectedItem, GLOBAL.YScaleStructure)
+        Dim activeViewItem As [GLOBAL].YScaleStructure = CType(Me.cbxView.SelectedItem, [GLOBAL].YScaleStructure)
 
         'User has changed the value of the ComboBox
         If (newSelectedIndex = 0) And Not (activeViewItem.nAutoOn = -1) Then
@@ -78,7 +78,7 @@ Public Class MeasurePrefsDlg
 
     Private Sub tbMinY_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbMinY.TextChanged
 
-        Dim activeViewItem As GLOBAL.YScaleStructure = CType(Me.cbxView.SelectedItem, GLOBAL.YScaleStructure)
+        Dim activeViewItem As [GLOBAL].YScaleStructure = CType(Me.cbxView.SelectedItem, [GLOBAL].YScaleStructure)
         Try
             ' Val stops at the first character it cannot read, so "12abc" gives 12 and empty text
             ' gives 0. Any exception sets 0.
@@ -91,7 +91,7 @@ Public Class MeasurePrefsDlg
 
     Private Sub tbMaxY_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbMaxY.TextChanged
 
-        Dim activeViewItem As GLOBAL.YScaleStructure = CType(Me.cbxView.SelectedItem, GLOBAL.YScaleStructure)
+        Dim activeViewItem As [GLOBAL].YScaleStructure = CType(Me.cbxView.SelectedItem, [GLOBAL].YScaleStructure)
 
         Try
             activeViewItem.nMax = CSng(Val(Me.tbMaxY.Text))

@@ -21,7 +21,7 @@ Public Class MultiFileMathDlg
         Cursor.Current = Cursors.Default
         Dim MFileCancelPositionX As Integer = Me.Left + btnMFileCancel.Left + 10
         Dim MFileCancelPositionY As Integer = Me.Top + btnMFileCancel.Bottom + 10
-        SetCursorPos(MFileCancelPositionX, MFileCancelPositionY)
+        Bitsy.SetCursorPos(MFileCancelPositionX, MFileCancelPositionY)
 
     End Sub
 

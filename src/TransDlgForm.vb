@@ -27,7 +27,7 @@ Friend Class TransDlgForm
 
         ' Moves the pointer 10 pixels right of and below the Cancel button's corner. With the
         ' designer values (form at 40,129, Cancel at 200,160, height 25), X = 250 and Y = 324.
-        Call SetCursorPos(X, Y)
+        Call Bitsy.SetCursorPos(X, Y)
 
     End Sub
 
