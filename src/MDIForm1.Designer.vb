@@ -257,6 +257,7 @@ Partial Class MDIForm1
         Me.MainMenu1.MenuItems.Add(Me.MenuIndicies)
         Me.MainMenu1.MenuItems.Add(Me.MenuSetup)
         Me.MainMenu1.MenuItems.Add(Me.MenuHelp)
+        Me.MainMenu1.MenuItems.Add(Me.ClearMenu)
         '
         'MenuFile
         '
@@ -331,7 +332,7 @@ Partial Class MDIForm1
         '
         'miPrint
         '
-        Me.miPrint.Enabled = False
+        Me.miPrint.Enabled = True
         Me.miPrint.Text = "Print..."
         '
         'miExit
