@@ -510,6 +510,11 @@ Partial Module ACQUIRE
 
                     gnValidSpectra = 0
                     gSpectra(17).FileName = gstrReferenceFileName
+                    ' ReadFile puts the file's reference column into slot 9, so the scan waits in
+                    ' gRefArray(9).
+                    For i = 0 To gSpectra(9).NumPoints - 1
+                        gRefArray(9, i) = gDataArray(9, i)
+                    Next i
 
                     ' In this case, the reference spectra is an array file
                     ReadFile(17)
@@ -519,7 +524,7 @@ Partial Module ACQUIRE
                         For i = 0 To gSpectra(9).NumPoints - 1
                             ' Each pixel becomes measured / file data * file reference. Example:
                             ' 2000 / 1000 * 800 = 1600.
-                            gDataArray(9, i) = gDataArray(9, i) / gDataArray(17, i)
+                            gDataArray(9, i) = gRefArray(9, i) / gDataArray(17, i)
                             gDataArray(9, i) = gDataArray(9, i) * gRefArray(17, i)
                             gRefArray(gnSPCNum, i) = gDataArray(9, i)
 

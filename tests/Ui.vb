@@ -21,6 +21,7 @@ Public Module Ui
     Private mStartupMessage As String
     Private mCom2 As String
     Private mStarted As Boolean
+    Private mUiThread As Thread
 
     Sub New()
         Directory.CreateDirectory(RunDir)
@@ -37,9 +38,9 @@ Public Module Ui
         mStarted = True
         mCom2 = Spectrometer("COM2", "7.2")
         Environment.SetEnvironmentVariable("COM2", mCom2)
-        Dim thread As New Thread(AddressOf Pump) With {.IsBackground = True}
-        thread.SetApartmentState(ApartmentState.STA)
-        thread.Start()
+        mUiThread = New Thread(AddressOf Pump) With {.IsBackground = True}
+        mUiThread.SetApartmentState(ApartmentState.STA)
+        mUiThread.Start()
         File.Delete(Path.Combine(AppDir, "Unispec.ini"))
         FirstStart.AddRange(DialogsOf(Sub() MDIForm1.DefInstance.Show()))
         Run(Sub() mStartupMessage = If(gShowSpectra, "", gstrUserMsg))
@@ -90,6 +91,7 @@ Public Module Ui
     ''' sits on its far end. Returns the path of the near end.
     ''' </summary>
     Public Function Spectrometer(ByVal name As String, Optional ByVal battery As String = Nothing) As String
+        EnsureStarted()
         Dim near As String = Path.Combine(RunDir, name)
         Dim far As String = near & ".device"
         Start("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", near, far))
@@ -97,17 +99,26 @@ Public Module Ui
         While Not (File.Exists(near) AndAlso File.Exists(far)) AndAlso Now < until
             Thread.Sleep(20)
         End While
-        If battery IsNot Nothing Then Start("mono", String.Format("{0} {1} {2}", Path.Combine(AppDir, "Spectrometer.exe"), far, battery))
+        If battery IsNot Nothing Then
+            ' Ready once its power-up beacon is on the way.
+            Start("mono", String.Format("{0} {1} {2}", Path.Combine(AppDir, "Spectrometer.exe"), far, battery)).StandardOutput.ReadLine()
+        End If
         Return near
     End Function
 
-    Private Sub Start(ByVal program As String, ByVal arguments As String)
-        Helpers.Add(Process.Start(New ProcessStartInfo(program, arguments) With {.UseShellExecute = False}))
-    End Sub
+    Private Function Start(ByVal program As String, ByVal arguments As String) As Process
+        Dim helper As Process = Process.Start(New ProcessStartInfo(program, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Helpers.Add(helper)
+        Return helper
+    End Function
 
     ''' <summary>Runs the action on the UI thread and waits for it; its exception is thrown here.</summary>
     Public Sub Run(ByVal action As Action)
         EnsureStarted()
+        If Thread.CurrentThread Is mUiThread Then
+            action()
+            Return
+        End If
         Dim failure As Exception = Nothing
         Using done As New ManualResetEventSlim
             Work.Add(Sub()
@@ -192,13 +203,19 @@ Public Module Ui
         Answered.Add(dialog)
         Dim message As FieldInfo = dialog.GetType().GetField("msgbox_text", Hidden)
         Dialogs.Add(If(message Is Nothing, dialog.Text, CStr(message.GetValue(dialog))))
-        Dim result As DialogResult
-        If Answers.Count > 0 Then
-            result = Answers.Dequeue()(dialog)
-        Else
-            result = If(dialog.GetType().GetField("owner", Hidden) Is Nothing, DialogResult.OK, DialogResult.Cancel)
-        End If
-        If result <> DialogResult.None Then dialog.DialogResult = result
+        Dim answer As Func(Of Form, DialogResult) = Nothing
+        If Answers.Count > 0 Then answer = Answers.Dequeue()
+        ' Answered outside this Tick: the timer does not tick again until its handler returns,
+        ' and an answer may open a dialog of its own.
+        dialog.BeginInvoke(New Action(Sub()
+                                          Dim result As DialogResult
+                                          If answer IsNot Nothing Then
+                                              result = answer(dialog)
+                                          Else
+                                              result = If(dialog.GetType().GetField("owner", Hidden) Is Nothing, DialogResult.OK, DialogResult.Cancel)
+                                          End If
+                                          If result <> DialogResult.None Then dialog.DialogResult = result
+                                      End Sub))
     End Sub
 
 End Module

@@ -20,6 +20,7 @@ Module Spectrometer
         If args.Length > 1 Then mBatteryVolts = Double.Parse(args(1), Globalization.CultureInfo.InvariantCulture)
         mPort = New FileStream(args(0), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
         Send(66)                ' power-up beacon of the boot loader
+        Console.WriteLine("Spectrometer stand-in ready on " & args(0))
         Dim running As Boolean = False
         Dim loadText As String = Nothing
         Do
@@ -57,14 +58,14 @@ Module Spectrometer
         Loop
     End Sub
 
-    ' Counts summed over the averages and held to 16 bits. The dark level stays when the shutter
-    ' is closed; light adds a peak that grows with integration time and intensity.
+    ' Counts of one scan, held to 16 bits, summed over the averages. The dark level stays when
+    ' the shutter is closed; light adds a peak that grows with integration time and intensity.
     Function Pixel(ByVal index As Integer) As Integer
         Dim level As Double = 120 + index \ 16
         If Not mShutterClosed Then
             level += mIntegrationTime * 8 * (1 + mIntensity / 1023) * Math.Exp(-((index - 140) / 55) ^ 2)
         End If
-        Return CInt(Math.Min(65535, Math.Round(level) * Math.Max(mAverages, 1)))
+        Return CInt(Math.Min(65535, Math.Round(level))) * Math.Max(mAverages, 1)
     End Function
 
     ' Each pixel goes as its difference from the one before (pixel 0 as itself): six bits and a
@@ -104,8 +105,13 @@ Module Spectrometer
         Return bytes.ToArray()
     End Function
 
+    ' The program ends when the other end of the line goes away.
     Function ReadByte() As Integer
-        Dim b As Integer = mPort.ReadByte()
+        Dim b As Integer = -1
+        Try
+            b = mPort.ReadByte()
+        Catch ex As IOException
+        End Try
         If b < 0 Then End
         Return b
     End Function
