@@ -4,6 +4,7 @@ Imports System.Runtime.InteropServices
 ''' Fields are laid out in the order CreateProcess fills them, so keep this order. The caller
 ''' must close hProcess and hThread with CloseHandle.
 ''' </summary>
+<StructLayout(LayoutKind.Sequential)> _
 Public Class ProcessInfo
 	Public hProcess As System.IntPtr
 	Public hThread As System.IntPtr

@@ -10,7 +10,7 @@ Friend Class ERASEFORM
 
 	Public Shared Property DefInstance() As ERASEFORM
 		Get
-			If m_vb6FormDefInstance Is Nothing Then
+			If m_vb6FormDefInstance Is Nothing OrElse m_vb6FormDefInstance.IsDisposed Then
 				' The flag lets the constructor register this new form as the shared instance; a
 				' form created with New elsewhere doesn't replace it.
 				m_InitializingDefInstance = True

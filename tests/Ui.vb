@@ -198,6 +198,8 @@ Public Module Ui
     End Sub
 
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        ' A dialog form shown again, as the DefInstance ones are, is a new dialog.
+        Answered.RemoveWhere(Function(f) Not f.Visible)
         Dim dialog As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible AndAlso Not Answered.Contains(f))
         If dialog Is Nothing Then Return
         Answered.Add(dialog)
