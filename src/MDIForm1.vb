@@ -1261,6 +1261,21 @@ Public Class MDIForm1
 
     End Sub
 
+    ''' <summary>
+    ''' On the desktop framework the arrow and paging keys move the focus between the panel buttons
+    ''' before any key down event; while the cursor is on they go to OnKeyDown, as on the device.
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+        If gMarkerActive Then
+            Select Case keyData
+                Case Keys.Left, Keys.Right, Keys.Up, Keys.Down, Keys.PageUp, Keys.PageDown, Keys.Home, Keys.End
+                    OnKeyDown(New KeyEventArgs(keyData))
+                    Return True
+            End Select
+        End If
+        Return MyBase.ProcessDialogKey(keyData)
+    End Function
+
     '/* * VB.NET Conversion note - changed to use key down event in order to trap the arrow keys
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
 

@@ -220,8 +220,9 @@ Public Class FileTests
                     GetType(Control).GetMethod("OnMouseDown", Hidden).Invoke(pbSpectraChart, {New MouseEventArgs(MouseButtons.Left, 1, middle, 100, 0)})
                     Assert.InRange(gSpectra(0).DatPoint, 127, 128)
                     Dim tapped As Integer = gSpectra(0).DatPoint
+                    ' Keys pressed while a panel button has the focus.
                     For Each k As Keys In {Keys.Right, Keys.PageDown, Keys.Left}
-                        GetType(Form).GetMethod("OnKeyDown", Hidden).Invoke(Menu(), {New KeyEventArgs(k)})
+                        Menu().btnPrefs.PreProcessMessage(Message.Create(Menu().btnPrefs.Handle, &H100, New IntPtr(k), IntPtr.Zero))
                     Next
                     Assert.Equal(tapped + 20, gSpectra(0).DatPoint)
                 End Sub)

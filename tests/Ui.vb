@@ -15,6 +15,7 @@ Public Module Ui
 
     Private ReadOnly Answers As New Queue(Of Func(Of Form, DialogResult))
     Private ReadOnly Answered As New HashSet(Of Form)
+    Private ReadOnly Shown As New List(Of Form)
     Private ReadOnly Work As New BlockingCollection(Of Action)
     Private ReadOnly Helpers As New List(Of Process)
     Private ReadOnly FirstStart As New List(Of String)
@@ -25,7 +26,12 @@ Public Module Ui
 
     Sub New()
         Directory.CreateDirectory(RunDir)
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Helpers.ForEach(Sub(p) p.Kill())
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub()
+                                                            Helpers.ForEach(Sub(p) p.Kill())
+                                                            ' Mono's finalizer of an undisposed form lays it out again after
+                                                            ' GDI+ has gone, and the process would end in that error.
+                                                            Shown.ForEach(Sub(f) GC.SuppressFinalize(f))
+                                                        End Sub
     End Sub
 
     ''' <summary>
@@ -42,7 +48,10 @@ Public Module Ui
         mUiThread.SetApartmentState(ApartmentState.STA)
         mUiThread.Start()
         File.Delete(Path.Combine(AppDir, "Unispec.ini"))
-        FirstStart.AddRange(DialogsOf(Sub() MDIForm1.DefInstance.Show()))
+        FirstStart.AddRange(DialogsOf(Sub()
+                                          MDIForm1.DefInstance.Show()
+                                          Shown.Add(MDIForm1.DefInstance)
+                                      End Sub))
         Run(Sub() mStartupMessage = If(gShowSpectra, "", gstrUserMsg))
     End Sub
 
@@ -83,6 +92,7 @@ Public Module Ui
                              pbSpectraChart = New PictureBox
                              MDIForm1.DefInstance = Nothing
                              MDIForm1.DefInstance.Show()
+                             Shown.Add(MDIForm1.DefInstance)
                          End Sub)
     End Function
 
@@ -203,6 +213,7 @@ Public Module Ui
         Dim dialog As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible AndAlso Not Answered.Contains(f))
         If dialog Is Nothing Then Return
         Answered.Add(dialog)
+        Shown.Add(dialog)
         Dim message As FieldInfo = dialog.GetType().GetField("msgbox_text", Hidden)
         Dialogs.Add(If(message Is Nothing, dialog.Text, CStr(message.GetValue(dialog))))
         Dim answer As Func(Of Form, DialogResult) = Nothing
