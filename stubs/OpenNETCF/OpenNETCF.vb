@@ -102,7 +102,12 @@ Namespace IO.Serial
             Dim buffer(1023) As Byte
             While mOpen
                 If poll(fds, 1, 20) > 0 Then
-                    Dim count As Integer = mStream.Read(buffer, 0, buffer.Length)
+                    Dim count As Integer
+                    Try
+                        count = mStream.Read(buffer, 0, buffer.Length)
+                    Catch ex As IOException
+                        RaiseEvent OnError(ex.Message)
+                    End Try
                     If count <= 0 Then Exit While
                     SyncLock mReceived
                         mReceived.AddRange(buffer.Take(count))
@@ -122,8 +127,12 @@ Namespace IO.Serial
         Public WriteOnly Property Output() As Byte()
             Set(ByVal value As Byte())
                 If Not mOpen Then Throw New CommPortException(mPortName & " is not open")
-                mStream.Write(value, 0, value.Length)
-                mStream.Flush()
+                Try
+                    mStream.Write(value, 0, value.Length)
+                    mStream.Flush()
+                Catch ex As IOException
+                    Throw New CommPortException(ex.Message)
+                End Try
             End Set
         End Property
 
