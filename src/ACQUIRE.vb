@@ -280,7 +280,7 @@ Partial Module ACQUIRE
                 gIntegralElementNum = 0
                 gAverageElementNum = 0
                 gDiagnosticsElementNum = 0
-                gTime0 = CType(Microsoft.VisualBasic.DateAndTime.Timer, Single)
+                gTime0 = Microsoft.VisualBasic.DateAndTime.Timer
             End If
             gElapsedTime = CType(Microsoft.VisualBasic.DateAndTime.Timer - gTime0, Single)
             gnSPCNum = 0

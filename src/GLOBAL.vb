@@ -218,7 +218,7 @@ Module [GLOBAL]
 	End Enum
 
 	Public gVoltage As Single
-	Public gTime0 As Single
+	Public gTime0 As Double
 	Public gIntegTime As Integer
 	Public gShowStdError As Short
 	Public gOldShowStdError As Short

@@ -40,6 +40,7 @@ Public Class FileTests
                 gAutoSaveNamePrefix = "field"
                 gAutoSaveIndex = 0
                 gstrDefaultDataPath = folder
+                gIndexReset = -1
             End Sub)
         Try
             Key("2"c)
