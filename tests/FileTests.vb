@@ -34,7 +34,12 @@ Public Class FileTests
     Public Sub AutoSaveNamesFilesByPrefixAndFiveDigitsInTheDefaultFolder()
         Dim folder As String = Path.Combine(RunDir, "auto")
         Directory.CreateDirectory(folder)
+        Dim indices As IndexType
         Run(Sub()
+                ' With bands defined, the elapsed time of the first scan after a reset goes
+                ' through the index calculation before the save.
+                indices = gIndexVal
+                gIndexVal.NumBands = 2
                 gAutoSaveOn = -1
                 gUserSuppliedName = 0
                 gAutoSaveNamePrefix = "field"
@@ -46,7 +51,10 @@ Public Class FileTests
             Key("2"c)
             Key("2"c)
         Finally
-            Run(Sub() gAutoSaveOn = 0)
+            Run(Sub()
+                    gAutoSaveOn = 0
+                    gIndexVal = indices
+                End Sub)
         End Try
         Assert.Equal({"field00001.spu", "field00002.spu"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
     End Sub
