@@ -102,7 +102,7 @@ Namespace IO.Serial
             Dim buffer(1023) As Byte
             While mOpen
                 If poll(fds, 1, 20) > 0 Then
-                    Dim count As Integer
+                    Dim count As Integer = 0
                     Try
                         count = mStream.Read(buffer, 0, buffer.Length)
                     Catch ex As IOException
