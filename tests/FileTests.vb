@@ -104,17 +104,22 @@ Public Class FileTests
             End Sub)
     End Sub
 
-    <Fact>
-    Public Sub FileMathCombinesTwoFilesByTheirTypes()
-        Dim file1 As String = Spu.Write("one.spu", Function(i) 100, Function(i) 1000)
-        Dim file2 As String = Spu.Write("two.spu", Function(i) 50 + i, Function(i) 500)
-        Answer(Fill(Of BiFileMathDlg)(Sub(d)
+    ''' <summary>Fills in the file maths dialog with two raw files and presses the operation.</summary>
+    Private Shared Function RawFiles(ByVal file1 As String, ByVal file2 As String, ByVal operation As Func(Of BiFileMathDlg, Button)) As Func(Of Form, DialogResult)
+        Return Fill(Of BiFileMathDlg)(Sub(d)
                                           d.tbFile1.Text = file1
                                           d.tbFile2.Text = file2
                                           d.rbFile1Raw.Checked = True
                                           d.rbFile2Raw.Checked = True
-                                          d.btnMath2Add.PerformClick()
-                                      End Sub, DialogResult.None))
+                                          operation(d).PerformClick()
+                                      End Sub, DialogResult.None)
+    End Function
+
+    <Fact>
+    Public Sub FileMathCombinesTwoFilesByTheirTypes()
+        Dim file1 As String = Spu.Write("one.spu", Function(i) 100, Function(i) 1000)
+        Dim file2 As String = Spu.Write("two.spu", Function(i) 50 + i, Function(i) 500)
+        Answer(RawFiles(file1, file2, Function(d) d.btnMath2Add))
         Run(Sub()
                 Menu().miPDataAdd.PerformClick()
                 Assert.Equal(160, gDataArray(0, 10))
@@ -137,20 +142,14 @@ Public Class FileTests
                                           d.tbFile1.Text = Path.Combine(RunDir, "none.spu")
                                           d.btnMath2Subtract.PerformClick()
                                       End Sub, DialogResult.Cancel))
-        Assert.Equal({"Add/Sub/Mult/Div Two Files", "File1 does not exist. Please reselect."}.Skip(1), DialogsOf(Sub() Menu().miPDataSubtract.PerformClick()).Skip(1))
+        Assert.Equal("File1 does not exist. Please reselect.", DialogsOf(Sub() Menu().miPDataSubtract.PerformClick())(1))
     End Sub
 
     <Fact>
     Public Sub TransformTakesABAndCThenCombinesTheFiles()
         Dim file1 As String = Spu.Write("t1.spu", Function(i) 100, Function(i) 1000)
         Dim file2 As String = Spu.Write("t2.spu", Function(i) 60, Function(i) 1000)
-        Answer(Fill(Of BiFileMathDlg)(Sub(d)
-                                          d.tbFile1.Text = file1
-                                          d.tbFile2.Text = file2
-                                          d.rbFile1Raw.Checked = True
-                                          d.rbFile2Raw.Checked = True
-                                          d.btnMath2Trans.PerformClick()
-                                      End Sub, DialogResult.None),
+        Answer(RawFiles(file1, file2, Function(d) d.btnMath2Trans),
                Fill(Of TransDlgForm)(Sub(d)
                                          d.ABox.Text = "2"
                                          d.BBox.Text = "3"

@@ -239,7 +239,8 @@ Public Class IndexTests
                                         d.RatioChk.Checked = True
                                         d.btnPrintOk.PerformClick()
                                     End Sub, DialogResult.None))
-        Assert.Equal({"Print"}.Take(0), DialogsOf(Sub() Menu().miPrint.PerformClick()).Skip(1))
+        ' Only the printer dialog itself: no message.
+        Assert.Single(DialogsOf(Sub() Menu().miPrint.PerformClick()))
         Run(Sub()
                 Assert.Equal("Ratio", gPrintedTitle)
                 Assert.False(PrinterForm.DefInstance.Visible)
