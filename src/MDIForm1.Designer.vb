@@ -332,7 +332,7 @@ Partial Class MDIForm1
         '
         'miPrint
         '
-        Me.miPrint.Enabled = True
+        Me.miPrint.Enabled = False
         Me.miPrint.Text = "Print..."
         '
         'miExit

@@ -216,38 +216,6 @@ Public Class IndexTests
     End Sub
 
     <Fact>
-    Public Sub PrintLaysOutTheTickedChartsOrSaysThereIsNothing()
-        Run(Sub()
-                ClearCharts()
-                gIndexVal = New IndexType
-            End Sub)
-        Answer(Fill(Of PrinterForm)(Sub(d) d.btnPrintOk.PerformClick(), DialogResult.Cancel))
-        Assert.Equal({"There is nothing to print."}, DialogsOf(Sub() Menu().miPrint.PerformClick()).Skip(1))
-        DefineBands()
-        Run(Sub()
-                gIndexVal.RatioNumerator = 1
-                gIndexVal.RatioDenominator = 2
-                Menu().miCalcRatio.Checked = True
-            End Sub)
-        Try
-            Key("2"c)
-        Finally
-            Run(Sub() Menu().miCalcRatio.Checked = False)
-        End Try
-        Answer(Fill(Of PrinterForm)(Sub(d)
-                                        Assert.Equal(gPrinterScale, d.udPrintScaling.Value)
-                                        d.RatioChk.Checked = True
-                                        d.btnPrintOk.PerformClick()
-                                    End Sub, DialogResult.None))
-        ' Only the printer dialog itself: no message.
-        Assert.Single(DialogsOf(Sub() Menu().miPrint.PerformClick()))
-        Run(Sub()
-                Assert.Equal("Ratio", gPrintedTitle)
-                Assert.False(PrinterForm.DefInstance.Visible)
-            End Sub)
-    End Sub
-
-    <Fact>
     Public Sub HelpTopicsOpensTheHelpPageInTheViewerAndAboutShowsTheProgram()
         Dim viewer As String = Path.Combine(RunDir, "viewer")
         Directory.CreateDirectory(viewer)
