@@ -73,7 +73,7 @@ Partial Module ACQUIRE
     Sub CopySpectraType(ByRef SPCSource As Int16, ByRef SPCDest As Int16)
         Dim i As Int16
 
-        For i = 0 To gSpectra(SPCDest).NumPoints - 1
+        For i = 0 To gSpectra(SPCSource).NumPoints - 1
             gDataArray(SPCDest, i) = gDataArray(SPCSource, i)
         Next i
         CopySpectraTypeExcludeData(SPCSource, SPCDest)
@@ -523,8 +523,12 @@ Partial Module ACQUIRE
                     If gnValidSpectra Then
                         For i = 0 To gSpectra(9).NumPoints - 1
                             ' Each pixel becomes measured / file data * file reference. Example:
-                            ' 2000 / 1000 * 800 = 1600.
-                            gDataArray(9, i) = gRefArray(9, i) / gDataArray(17, i)
+                            ' 2000 / 1000 * 800 = 1600. A zero in the file's data gives 0.
+                            If gDataArray(17, i) <> 0 Then
+                                gDataArray(9, i) = gRefArray(9, i) / gDataArray(17, i)
+                            Else
+                                gDataArray(9, i) = 0
+                            End If
                             gDataArray(9, i) = gDataArray(9, i) * gRefArray(17, i)
                             gRefArray(gnSPCNum, i) = gDataArray(9, i)
 
@@ -684,7 +688,7 @@ Partial Module ACQUIRE
             End If
         Next
 
-        If EndLoop = 5000 Or i = 100 Then
+        If Not success Then
             gnBadConnection = -1
             SerialPort.Close()
             SerialPort.Settings.BaudRate = OpenNETCF.IO.Serial.BaudRates.CBR_19200
@@ -831,13 +835,13 @@ Partial Module ACQUIRE
     ''' </summary>
     Public Sub SerialAcquisition(ByRef aTempArray() As Int32, ByRef aPoints As Int32, ByRef aNumToAverage As Int16)
         Dim j As Int16, i As Int16
-        Dim ChT As Int16   'channel timing = time between odd and even channel measurements
+        Dim ChT As Int32   'channel timing = time between odd and even channel measurements
         Dim Dir As Int16   'direction = +1 for convergent pair, -1 for divergent pair, 0 for bad pair
         Dim CompensateForPhase As Single   'compensation for phase shift
         Dim PixnInc As Int16    'number of adjacent pixels used to compensate    
 
         Dim CompVelocity As Single  'Compensation Velocity
-        Dim CompAccel As Int16      'Compensation Acceleration
+        Dim CompAccel As Int32      'Compensation Acceleration
         Dim Valid As Int16      'No. of valid channels with time-of-flight within limits
         Dim AverageCompensation As Single  'average Comp value computed from phase shift
 
@@ -1185,6 +1189,8 @@ Partial Module ACQUIRE
                 template(0) = &H2
                 SerialPort.Output = template
                 gScanBytesReceived = 0
+                gNexBin = 0
+                gNexByte = 0
 
                 StartTime = DateTime.Now
                 EndTime = StartTime.AddMilliseconds(10000)
@@ -1774,6 +1780,7 @@ Partial Module ACQUIRE
 
 
         Catch ex As Exception
+            gNumToAverage = lastxaknum2ave
             strmsgz = String.Format("{0} Error doing auto set integration. Retry Preferences Dialog.", ex.Message)
             DebugLogWriteLine(strmsgz + "Scan params probably not sent.", ETrace.eBreif)
             MsgBox(strmsgz, MsgBoxStyle.Exclamation, "UniSpec")

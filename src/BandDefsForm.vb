@@ -144,12 +144,13 @@ Friend Class BandDefsForm
         End If
 
 Cleanup:
-        ' Only the literal text "0" empties the list. Empty or non-numeric text leaves the list
-        ' and NumBands as they were.
+        ' Only the literal text "0" empties the list and sets NumBands to 0. Empty or non-numeric
+        ' text leaves the list and NumBands as they were.
         If tbNumBands.Text = "0" Then
             Do Until lbxBands.Items.Count <= 0
                 lbxBands.Items.RemoveAt(0)
             Loop
+            gIndexVal.NumBands = 0
             ReDim Preserve gBandStartArray(gIndexVal.NumBands)
             ReDim Preserve gBandEndArray(gIndexVal.NumBands)
         End If

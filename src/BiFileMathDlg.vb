@@ -93,9 +93,8 @@ Public Class BiFileMathDlg
             'Check for Proper extension
             strDefaultPath = System.IO.Path.GetDirectoryName(SpectraOpenFileDialog.FileName)
             strDefaultFileName = System.IO.Path.GetFileName(SpectraOpenFileDialog.FileName)
-            ' The comparison is case-sensitive under the default Option Compare Binary, so a name
-            ' ending in ".SPU" is refused and the text box keeps its old path.
-            If System.IO.Path.GetExtension(SpectraOpenFileDialog.FileName) = ".spu" Then
+            ' The extension is compared in lower case, so a name ending in ".SPU" is taken too.
+            If LCase(System.IO.Path.GetExtension(SpectraOpenFileDialog.FileName)) = ".spu" Then
                 Me.tbFile1.Text = SpectraOpenFileDialog.FileName
             Else
                 MsgBox("Selected file must be of type .spu", MsgBoxStyle.Exclamation, "UniSpec")
@@ -122,7 +121,7 @@ Public Class BiFileMathDlg
             'Check for Proper extension
             strDefaultPath = System.IO.Path.GetDirectoryName(SpectraOpenFileDialog.FileName)
             strDefaultFileName = System.IO.Path.GetFileName(SpectraOpenFileDialog.FileName)
-            If System.IO.Path.GetExtension(SpectraOpenFileDialog.FileName) = ".spu" Then
+            If LCase(System.IO.Path.GetExtension(SpectraOpenFileDialog.FileName)) = ".spu" Then
                 Me.tbFile2.Text = SpectraOpenFileDialog.FileName
             Else
                 MsgBox("Selected file must be of type .spu", MsgBoxStyle.Exclamation, "UniSpec")
@@ -209,6 +208,7 @@ Public Class BiFileMathDlg
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
             End If
         End If
+        TransDlg.Dispose()
     End Sub
 
     Private Sub SetupSpectra()
@@ -368,6 +368,7 @@ Public Class BiFileMathDlg
     End Sub
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
         ' Browse1 starts with focus, so Enter first opens the File1 picker.
         Me.btnMath2Browse1.Focus()
     End Sub

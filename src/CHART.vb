@@ -129,12 +129,12 @@ Module CHART
                         lMin = gRefArray(aSPCNum, gLowerEle) / gDataArray(aSPCNum, gLowerEle)
                         lMax = gRefArray(aSPCNum, gLowerEle) / gDataArray(aSPCNum, gLowerEle)
                         If lMin > 0 Then
-                            ' Example: a ratio of 10 gives Math.Log(10) / 2.306, about 0.9985.
+                            ' Example: a ratio of 10 gives Math.Log10(10) = 1.
                             ' Non-positive ratios and zero data values become 0.
-                            lMin = CSng(Math.Log(lMin) / 2.306)
+                            lMin = CSng(Math.Log10(lMin))
                         End If
                         If lMax > 0 Then
-                            lMax = CSng(Math.Log(lMax) / 2.306)
+                            lMax = CSng(Math.Log10(lMax))
                         End If
                     Else
                         lMin = 0
@@ -144,7 +144,7 @@ Module CHART
                         If gDataArray(aSPCNum, gele) <> 0 Then
                             lCurVal = gRefArray(aSPCNum, gele) / gDataArray(aSPCNum, gele)
                             If lCurVal > 0 Then
-                                lCurVal = CSng(Math.Log(lCurVal) / 2.306)
+                                lCurVal = CSng(Math.Log10(lCurVal))
                             Else
                                 lCurVal = 0
                             End If
@@ -204,8 +204,8 @@ Module CHART
             ' Manual scale replaces only the axis bounds. MinY and MaxY below still hold the data
             ' extremes.
             If Not gAutoScaleOnArray(FormFromSPCNum(aSPCNum)) Then
-                lBaseLine = CSng(gManScaleMinYArray(FormFromSPCNum(gnSPCNum)))
-                lTop = CSng(gManScaleMaxYArray(FormFromSPCNum(gnSPCNum)))
+                lBaseLine = CSng(gManScaleMinYArray(FormFromSPCNum(aSPCNum)))
+                lTop = CSng(gManScaleMaxYArray(FormFromSPCNum(aSPCNum)))
             End If
 
             If lTop <> lBaseLine Then
@@ -251,7 +251,7 @@ Module CHART
                         If gDataArray(aSPCNum, gele) <> 0 Then
                             lResult = gRefArray(aSPCNum, gele) / gDataArray(aSPCNum, gele)
                             If lResult > 0.0! Then
-                                lResult = CSng(Math.Log(lResult) / 2.306)
+                                lResult = CSng(Math.Log10(lResult))
                             Else
                                 lResult = 0
                             End If
@@ -1009,6 +1009,7 @@ Module CHART
             gMarkerToView = aSPCNum
         End If
         If gSpectra(aSPCNum).NumPoints = 0 Then
+            gMarkerToView = -1
             Exit Sub
         End If
         ' Index slots above 7 draw alone, except the experimental index, which overlays from

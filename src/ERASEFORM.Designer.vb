@@ -95,6 +95,7 @@ Partial Class ERASEFORM
         Me.Controls.Add(Me.Label1)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Location = New System.Drawing.Point(378, 133)
+        Me.KeyPreview = True
         Me.Text = "Erase"
 
     End Sub

@@ -1001,14 +1001,16 @@ Module FILEUTIL
                     SaveFileDialog1.FileName = SaveFileDialog1.FileName & ".dat"
                 End If
                 Try
-                    ' The copy is made before the writer is closed, so a failed copy leaves the
-                    ' kinetic file and its open writer as they were. After a successful copy the
-                    ' file is recreated empty (append False). Because aSW is ByRef, the caller's
-                    ' variable receives the new writer.
-                    File.Copy(gstrAppPath & "\" & aKineticFileName, SaveFileDialog1.FileName, True)
+                    ' The writer is closed before the copy, which can't read a file held open
+                    ' for writing. After a successful copy the file is recreated empty (append
+                    ' False); after a failed one it is reopened for appending, so the kinetic file
+                    ' goes on as it was. Because aSW is ByRef, the caller's variable receives the
+                    ' new writer.
                     aSW.Close() 'close it
+                    File.Copy(gstrAppPath & "\" & aKineticFileName, SaveFileDialog1.FileName, True)
                     aSW = New StreamWriter(gstrAppPath & "\" & aKineticFileName, False, System.Text.Encoding.GetEncoding(1252))
                 Catch ex As Exception
+                    aSW = New StreamWriter(gstrAppPath & "\" & aKineticFileName, True, System.Text.Encoding.GetEncoding(1252))
                     Dim s As String = String.Format("SaveKineticData: Error saving file: {0} err={1}", SaveFileDialog1.FileName, ex.Message)
                     Call DebugLogWriteLine(s, ETrace.eBreif)
                     s = String.Format("Error saving file '{0}'. May be write protected or in use by another program.", SaveFileDialog1.FileName)

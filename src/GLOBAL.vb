@@ -408,7 +408,7 @@ Module [GLOBAL]
 	Public Const KEY_UP As Short = &H26
 	Public Const KEY_RIGHT As Short = &H27
 	Public Const KEY_DOWN As Short = &H28
-	Public Const gkKEY_DEL As Short = &H27
+	Public Const gkKEY_DEL As Short = &H2E
 	Public Const KEY_F1 As Short = 112
 	Public Const KEY_F2 As Short = 113
 	Public Const KEY_F3 As Short = 114

@@ -231,7 +231,7 @@ Case_out:
             'Calculate diagnostic and show diagnostic
             If MDIForm1.DefInstance.miCalcDiag.Checked Then
                 FunctionName = "Diagnostic Index"
-                tResult14 = Integrate(gIndexVal.Diagnostics - 1, gIndexVal.Diagnostics, SPCToView)
+                gIndexVal.Diagnostics = gVoltage
                 gStartSPCNum = 16
                 ShowIndexChart(gVoltage, 16, gDiagnosticsElementNum, gElapsedTime)
                 gDiagnosticsElementNum += 1
@@ -656,7 +656,7 @@ End Try
         Else
             'exit the routine if the value XPos is not -1 and Inkey is not
             'zero 1...
-            Exit Sub
+            GoTo PointsFewer
         End If
 
         'only do the stuff in this part of the routine if the
@@ -909,6 +909,9 @@ End Try
             mybrush.Dispose()
         End If
 PointsFewer:
+        Marker.Dispose()
+        mybrush.Dispose()
+        msFont.Dispose()
         Exit Sub
     End Sub
 
@@ -968,7 +971,7 @@ PointsFewer:
 
     End Sub
 
-    Public Sub CalcNewSPCNum(ByVal NewSPCNum As Object, ByVal OldSPCNum As Object)
+    Public Sub CalcNewSPCNum(ByRef NewSPCNum As Object, ByRef OldSPCNum As Object)
 
         Dim NewSPCFormNumber As Short
 
@@ -1021,10 +1024,10 @@ PointsFewer:
     End Sub
 
     ''' <summary>
-    ''' The arguments are ByVal, so the only lasting result is gFormSPCArray(gnOnFormX). With
-    ''' minimum 11 and maximum 12, current chart 11 becomes 12.
+    ''' The old and new chart numbers go back to the caller, and the new one is kept in
+    ''' gFormSPCArray(gnOnFormX). With minimum 11 and maximum 12, current chart 11 becomes 12.
     ''' </summary>
-    Public Sub RotateSPCNum(ByVal oldspcnum As Object, ByVal newspcnum As Object, ByVal minimumspcnum As Object, ByVal maximumspcnum As Object)
+    Public Sub RotateSPCNum(ByRef oldspcnum As Object, ByRef newspcnum As Object, ByVal minimumspcnum As Object, ByVal maximumspcnum As Object)
 
         oldspcnum = gFormSPCArray(gnOnFormX)
 

@@ -334,15 +334,14 @@ Module MATHUTIL
             Sum = Sum + gDataArray(SPCNum, i)
         Next i
 
-        ' At this point i is WavEnd + 1, the value the For loop leaves, and both edge corrections
-        ' below use the spacing around it.
+        ' Each edge correction uses the sample spacing around its own edge sample.
         Integrate = Sum
 
         'Correct for beginning of band
-        Integrate = Integrate - (gBandStartArray(BandNumber) - ((gWaveArray(SPCNum, WavSt) + gWaveArray(SPCNum, WavSt - 1)) / 2)) / (gWaveArray(SPCNum, i + 1) - gWaveArray(SPCNum, i - 1)) * 2 * gDataArray(SPCNum, WavSt)
+        Integrate = Integrate - (gBandStartArray(BandNumber) - ((gWaveArray(SPCNum, WavSt) + gWaveArray(SPCNum, WavSt - 1)) / 2)) / (gWaveArray(SPCNum, WavSt + 1) - gWaveArray(SPCNum, WavSt - 1)) * 2 * gDataArray(SPCNum, WavSt)
 
         'Correct for end of band
-        Integrate = Integrate - ((gWaveArray(SPCNum, WavEnd) + gWaveArray(SPCNum, WavEnd + 1)) / 2 - gBandEndArray(BandNumber)) / (gWaveArray(SPCNum, i + 1) - gWaveArray(SPCNum, i - 1)) * 2 * gDataArray(SPCNum, WavEnd)
+        Integrate = Integrate - ((gWaveArray(SPCNum, WavEnd) + gWaveArray(SPCNum, WavEnd + 1)) / 2 - gBandEndArray(BandNumber)) / (gWaveArray(SPCNum, WavEnd + 1) - gWaveArray(SPCNum, WavEnd - 1)) * 2 * gDataArray(SPCNum, WavEnd)
 
         ' Junk is the inclusive point count, so WavSt 10 and WavEnd 14 average five samples.
         ' AverageVal divides the uncorrected Sum and so ignores the edge corrections.
@@ -384,14 +383,14 @@ Module MATHUTIL
         If i Then
             'Exponential notation
             BuffInt = Val(Mid(BuffStr, i + 1))
-            ' In exponent form the scale is 10^(3 - exponent), so 1.2345E-05 uses 10^8 and gives
-            ' 1.235E-05.
-            BuffSng = 10 ^ (3 - BuffInt)
+            ' In exponent form the scale is 10^(2 - exponent), so 1.2345E-05 uses 10^7 and gives
+            ' 1.23E-05.
+            BuffSng = 10 ^ (2 - BuffInt)
         Else
             NumPts = Len(BuffStr)
             DecPos = InStr(BuffStr, ".")
             If DecPos = 0 Then
-                DecPos = NumPts
+                DecPos = NumPts + 1
             End If
             For k = 1 To NumPts
                 BuffChar = Asc(Mid(BuffStr, k, 1))
@@ -407,7 +406,9 @@ Module MATHUTIL
                 End If
             Next k
             ' k is the position of the third significant digit, or NumPts + 1 if the loop ran out.
-            ' When there is no decimal point, DecPos was set to the string length.
+            ' When there is no decimal point, DecPos was set just past the string. A digit before
+            ' the point has no point between it and DecPos, so it moves up one place.
+            If k < DecPos Then k = k + 1
             BuffSng = 10 ^ (k - DecPos)
         End If
         ' Adding 0.5001 before Int rounds halves upward.
@@ -724,8 +725,8 @@ Module MATHUTIL
                 gDataArray(AverageStdplus, k) = gDataArray(AvgSpectrumNum, k) + Deviat
                 gWaveArray(AverageMinus, k) = gWaveArray(ReadSpectrumNum, k)
                 gWaveArray(AverageStdplus, k) = gWaveArray(ReadSpectrumNum, k)
-                gRefArray(AverageMinus, k) = gRefArray(SampleArraySpectrumNum, k)
-                gRefArray(AverageStdplus, k) = gRefArray(SampleArraySpectrumNum, k)
+                gRefArray(AverageMinus, k) = 1
+                gRefArray(AverageStdplus, k) = 1
             Next k
 
         End If
@@ -1173,7 +1174,7 @@ Module MATHUTIL
                     Next i
                 End If
                 For i = FALSE To gSpectra(gnSPCNum).NumPoints - 1
-                    gDataArray(gnSPCNum, i) = gTransFormA * gDataArray(1, i) + gTransFormB * gDataArray(2, i) / gRefArray(2, i) + gTransFormC
+                    gDataArray(gnSPCNum, i) = gTransFormA * Array1(1, i) + gTransFormB * Array2(2, i) / gRefArray(2, i) + gTransFormC
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
                     gRefArray(gnSPCNum, i) = 1
                 Next i

@@ -863,8 +863,9 @@ Public Class MDIForm1
             gstrDefaultDataPath = System.IO.Path.GetDirectoryName(MeasurePrefsForm.udDefaultDirectory.Text)
             gstrDefaultDataFilename = System.IO.Path.GetFileName(MeasurePrefsForm.udDefaultDirectory.Text)
 
-            ' The chosen folder goes to the front of the path list, which fills the dialog's list
-            ' next time.
+            ' The chosen folder goes to the front of the path list, once, which fills the dialog's
+            ' list next time.
+            gPathArrayList.Remove(gstrDefaultDataPath)
             gPathArrayList.Insert(0, gstrDefaultDataPath)
 
             gAutoScanDelay = CSng(MeasurePrefsForm.udScanDelay.Value)
@@ -1091,10 +1092,8 @@ Public Class MDIForm1
                                 ' or a non-positive ratio gives 0.
                                 gDataArray(gnSPCNum, ptr) = gDataArray(9, ptr) / gDataArray(gnSPCNum, ptr)
                                 If gDataArray(gnSPCNum, ptr) > 0 Then
-                                    ' Dividing the natural log by 2.306 gives a base-10 value.
-                                    ' Example: reference/data = 10 gives ln 10 ≈ 2.303, so the
-                                    ' result is about 0.999.
-                                    gDataArray(gnSPCNum, ptr) = CSng(Math.Log(gDataArray(gnSPCNum, ptr)) / 2.306)
+                                    ' The base-10 log. Example: reference/data = 10 gives 1.
+                                    gDataArray(gnSPCNum, ptr) = CSng(Math.Log10(gDataArray(gnSPCNum, ptr)))
                                 Else
                                     gDataArray(gnSPCNum, ptr) = 0
                                 End If
@@ -1758,11 +1757,12 @@ Public Class MDIForm1
                 DebugLogWriteLine("User set Coef C to nonnumber, using 0", ETrace.eBreif)
 
             End Try
-            ' Index 3 is the digit after "COM"; for example, "COM3: debug port" gives "3".
+            ' The digits run from index 3 to the colon; for example, "COM3: debug port" gives "3"
+            ' and "COM12:" gives "12".
             tempStr = CType(SysParamForm.cbxComPort.SelectedItem, String)
 
-            '/* only retrieve last digit
-            strPortDigit = tempStr.Substring(3, 1)
+            '/* only retrieve the port digits
+            strPortDigit = tempStr.Substring(3, tempStr.IndexOf(":") - 3)
             Dim myShort As Short
 
             Try
@@ -1840,6 +1840,8 @@ Public Class MDIForm1
 
         ' Opens the help page beside the executable in peghelp.exe; the result is not checked.
         Bitsy.CreateProcess("peghelp.exe", gstrAppPath & "\DalvoDorHelp.htm", IntPtr.Zero, IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, myStrverzel, procInfo)
+        Bitsy.CloseHandle(procInfo.hProcess)
+        Bitsy.CloseHandle(procInfo.hThread)
 
     End Sub
 

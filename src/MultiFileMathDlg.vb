@@ -49,8 +49,8 @@ Public Class MultiFileMathDlg
 
             Dim strFileExt As String = System.IO.Path.GetExtension(Dlg.FileName)
 
-            ' The comparison is case-sensitive, so only a lowercase ".spu" extension is accepted.
-            If strFileExt = ".spu" Then
+            ' The extension is compared in lower case, so ".SPU" is accepted too.
+            If LCase(strFileExt) = ".spu" Then
                 ' The full path is stored, and nothing stops the same file being added twice; it
                 ' is then averaged once per entry.
                 lbMFiles.Items.Add(Dlg.FileName)
@@ -115,6 +115,7 @@ Public Class MultiFileMathDlg
     End Sub
 
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        MyBase.OnLoad(e)
         ' Browse starts with focus, so Enter first opens the file dialog.
         Me.btnMFileBrowse.Focus()
     End Sub

@@ -37,6 +37,8 @@ Module PRNTCHRT
             MinXval = [GLOBAL].gSpectra(SPCNum).MinX
             MaxXval = [GLOBAL].gSpectra(SPCNum).MaxX
         End If
+        ' A zero high limit means "up to the last sample".
+        If MaxXval = 0 Then MaxXval = [GLOBAL].gWaveArray(SPCNum, [GLOBAL].gSpectra(SPCNum).NumPoints - 1)
         sngDataRange = MaxXval - MinXval
         XOffSet = [GLOBAL].gSpectra(SPCNum).LeftGridPos + YMinOffSet
         StartPt = 0
@@ -428,11 +430,15 @@ Module PRNTCHRT
         On Error Resume Next
         If (ChartSize > 5000) Then
         End If
+        On Error GoTo 0
         If SPCNum < 8 Then [GLOBAL].gMdiform1StartSPCNum = [GLOBAL].gStartSPCNum
         If [GLOBAL].gMarkerToView = -1 Then
             [GLOBAL].gMarkerToView = SPCNum
         End If
-        If [GLOBAL].gSpectra(SPCNum).NumPoints = 0 Then Exit Sub
+        If [GLOBAL].gSpectra(SPCNum).NumPoints = 0 Then
+            [GLOBAL].gMarkerToView = -1
+            Exit Sub
+        End If
 
         ' ********************************** Draw The Spectral Grid *****************************************
         If (SPCNum > 7) And Not (SPCNum = 12) Then
@@ -448,7 +454,7 @@ Module PRNTCHRT
         ' draw 6, 7, 0, 1, 2.
         If MinSPCNum > SPCNum Then
             For j = MinSPCNum To 7
-
+                PrinterDrawDataOnChart(j)
             Next j
             For j = 0 To SPCNum
 
@@ -460,7 +466,6 @@ Module PRNTCHRT
         Else
             For j = MinSPCNum To SPCNum
 
-                If j = SPCNum Then PrinterLabelYAxis([GLOBAL].gMarkerToView)
                 ' With standard error shown, every channel after 0 is given channel 0's Y range
                 ' and scale so they overlay on one axis. This change stays in gSpectra after
                 ' printing.
@@ -469,6 +474,7 @@ Module PRNTCHRT
                     [GLOBAL].gSpectra(j).GridMaxY = [GLOBAL].gSpectra(0).GridMaxY
                     [GLOBAL].gSpectra(j).YScaleFactor = [GLOBAL].gSpectra(0).YScaleFactor
                 End If
+                If j = SPCNum Then PrinterLabelYAxis([GLOBAL].gMarkerToView)
                 PrinterDrawDataOnChart(j)
             Next j
         End If

@@ -203,6 +203,7 @@ Friend Class PrinterForm
             Exit Sub
 pErr:
             MsgBox("Printer Error", MsgBoxStyle.ApplicationModal + MsgBoxStyle.Exclamation, "UniSpec")
+            gPageNum = 0
             On Error GoTo 0
             Exit Sub
         End If

@@ -105,6 +105,7 @@ Partial Class SysParamDlg
         '
         Me.btnSysParamCancel.Location = New System.Drawing.Point(169, 184)
         Me.btnSysParamCancel.Text = "Cancel"
+        Me.btnSysParamCancel.CausesValidation = False
         '
         'btnResetDetector
         '

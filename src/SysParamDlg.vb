@@ -90,9 +90,10 @@ Public Class SysParamDlg
     Private Sub tbCoefA_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefA.Validating
 
         Try
-            Dim nVal As Double = Val(tbCoefA.Text)
+            Dim nVal As Double = CDbl(tbCoefA.Text)
         Catch exc As Exception
             MsgBox("Coefficient A must be a number.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "UniSpec")
+            e.Cancel = True
             Exit Sub
         End Try
     End Sub
@@ -100,9 +101,10 @@ Public Class SysParamDlg
     Private Sub tbCoefB_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefB.Validating
 
         Try
-            Dim nVal As Double = Val(tbCoefB.Text)
+            Dim nVal As Double = CDbl(tbCoefB.Text)
         Catch exc As Exception
             MsgBox("Coefficient B must be a number.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "UniSpec")
+            e.Cancel = True
             Exit Sub
         End Try
     End Sub
@@ -110,9 +112,10 @@ Public Class SysParamDlg
     Private Sub tbCoefC_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefC.Validating
 
         Try
-            Dim nVal As Double = Val(tbCoefC.Text)
+            Dim nVal As Double = CDbl(tbCoefC.Text)
         Catch exc As Exception
             MsgBox("Coefficient C must be a number.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "UniSpec")
+            e.Cancel = True
             Exit Sub
         End Try
     End Sub
@@ -126,6 +129,7 @@ Public Class SysParamDlg
             Dim hGPIO As IntPtr = Bitsy.CreateFile("GPI5:", &HC0000000, 0, Nothing, _
             3, 0, _
             Nothing)
+            If hGPIO = New IntPtr(-1) Then Throw New System.IO.IOException("GPI5: could not be opened.")
             Dim n As Int32
             Dim temp As Byte = 0
             ' The line is held at 0 for five seconds before returning to 1; the UI thread is

@@ -49,6 +49,7 @@ Partial Friend Class TransDlgForm
         Me.btnTransDlgCancel.Location = New System.Drawing.Point(200, 160)
         Me.btnTransDlgCancel.Size = New System.Drawing.Size(97, 25)
         Me.btnTransDlgCancel.Text = "Cancel"
+        Me.btnTransDlgCancel.CausesValidation = False
         Me.btnTransDlgOk.Location = New System.Drawing.Point(96, 160)
         Me.btnTransDlgOk.Size = New System.Drawing.Size(89, 25)
         Me.btnTransDlgOk.Text = "OK"

@@ -131,25 +131,28 @@ Friend Class TransDlgForm
 
     Private Sub ABox_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ABox.Validating
         Try
-            Val(ABox.Text)
+            Dim v As Single = CSng(ABox.Text)
         Catch ex As Exception
             MsgBox("Factor A must be a number.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "UniSpec")
+            e.Cancel = True
         End Try
 
     End Sub
     Private Sub BBox_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles BBox.Validating
         Try
-            Val(BBox.Text)
+            Dim v As Single = CSng(BBox.Text)
         Catch ex As Exception
             MsgBox("Factor B must be a number.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "UniSpec")
+            e.Cancel = True
         End Try
     End Sub
 
     Private Sub CBox_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CBox.Validating
         Try
-            Val(CBox.Text)
+            Dim v As Single = CSng(CBox.Text)
         Catch ex As Exception
             MsgBox("Factor C must be a number.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "UniSpec")
+            e.Cancel = True
         End Try
     End Sub
 

@@ -161,6 +161,31 @@ Public Class FileTests
                 Assert.Equal(2 * 100 + 3 * 60 + 1, gDataArray(0, 10))
                 Assert.Equal(EUniSpecMath.eTransform, gMathOp)
             End Sub)
+        ' A reference file 1 enters by its reference column, a reflectance file 2 as a ratio.
+        Answer(Fill(Of BiFileMathDlg)(Sub(d)
+                                          d.rbFile1Reference.Checked = True
+                                          d.rbFile2Reflectance.Checked = True
+                                          d.btnMath2Trans.PerformClick()
+                                      End Sub, DialogResult.None),
+               Fill(Of TransDlgForm)(Sub(d) d.btnTransDlgOk.PerformClick(), DialogResult.None))
+        Run(Sub()
+                Menu().miPDataTForm.PerformClick()
+                Assert.Equal(2 * 1000 + 3 * 60 / 1000 + 1, gDataArray(0, 10), 3)
+            End Sub)
+        ' A factor that is not a number is refused when its box is left.
+        Dim refused As New List(Of Boolean)
+        Answer(Fill(Of BiFileMathDlg)(Sub(d) d.btnMath2Trans.PerformClick(), DialogResult.Cancel),
+               Fill(Of TransDlgForm)(Sub(d)
+                                         For Each box As TextBox In {d.ABox, d.BBox, d.CBox}
+                                             Dim number As String = box.Text
+                                             box.Text = "x"
+                                             refused.Add(Not d.ValidateChildren())
+                                             box.Text = number
+                                         Next
+                                     End Sub, DialogResult.Cancel))
+        Dim shown As List(Of String) = DialogsOf(Sub() Menu().miPDataTForm.PerformClick())
+        Assert.Equal({"Factor A must be a number.", "Factor B must be a number.", "Factor C must be a number."}, shown.Skip(2))
+        Assert.Equal({True, True, True}, refused)
     End Sub
 
     <Fact>
@@ -181,6 +206,10 @@ Public Class FileTests
                 Assert.Equal(0.11 - spread, gDataArray(1, 10), 4)
                 Assert.Equal(EUniSpecMath.eAverage, gMathOp)
                 Assert.Equal(3, gNumOverlays)
+                ' The spread curves hold ratios too, so the reflectance view shows them as they are.
+                Menu().btnToggleRawView.PerformClick()
+                Assert.Equal(0.11 + spread, gSpectra(0).MaxY, 4)
+                Menu().miViewRaw.PerformClick()
             End Sub)
     End Sub
 
@@ -205,7 +234,7 @@ Public Class FileTests
                 Assert.Equal(0.5, gSpectra(0).MaxY, 4)
                 Assert.Equal(EDisplayMode.eDisplayReflectance, gnMainViewModifier)
                 Menu().miViewAbsorbance.PerformClick()
-                Assert.Equal(Math.Log(2) / 2.306, gSpectra(0).MaxY, 4)
+                Assert.Equal(Math.Log10(2), gSpectra(0).MaxY, 4)
                 Menu().miViewRaw.PerformClick()
                 Assert.Equal(500, gSpectra(0).MaxY)
                 Menu().miViewDark.PerformClick()

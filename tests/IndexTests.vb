@@ -33,6 +33,9 @@ Public Class IndexTests
                 Assert.Equal(2, gIndexVal.NumBands)
                 Assert.Equal(700, gBandStartArray(1))
             End Sub)
+        Answer(Fill(Of BandDefsForm)(Sub(d) d.tbNumBands.Text = "0"))
+        Run(Sub() Menu().miBandDefs.PerformClick())
+        Assert.Contains("Number Of Bands=0", Ini)
     End Sub
 
     <Fact>
@@ -70,6 +73,20 @@ Public Class IndexTests
                 Assert.Equal(1 / 3, gIndexVal.NormDiff, 5)
                 Assert.Equal((200 - 100) / (100 + 100), gIndexVal.Experimental, 5)
                 Assert.Equal(200, gIndexVal.AverageResult)
+            End Sub)
+        ' Integral over a band from halfway between samples 249 and 250 to sample 254, where the
+        ' data is 100: the last sample counts half.
+        Run(Sub()
+                gBandStartArray(0) = (gWaveArray(0, 249) + gWaveArray(0, 250)) / 2
+                gBandEndArray(0) = gWaveArray(0, 254)
+                gIndexVal.Integral = 1
+                Menu().miCalcIntegral.Checked = True
+            End Sub)
+        Answer(FileName(StepFile()))
+        Run(Sub()
+                Menu().miReadData.PerformClick()
+                Menu().miCalcIntegral.Checked = False
+                Assert.InRange(gIndexVal.IntegralResult, 445, 455)
             End Sub)
     End Sub
 
@@ -113,6 +130,9 @@ Public Class IndexTests
                 Menu().miCalcRatio.Checked = True
                 Menu().miCalcDiag.Checked = True
                 gIndexReset = -1
+                gAutoScaleOnArray(1) = 0
+                gManScaleMinYArray(1) = 1
+                gManScaleMaxYArray(1) = 3
             End Sub)
         Try
             Key("2"c)
@@ -121,9 +141,11 @@ Public Class IndexTests
                     Menu().miViewRatio.PerformClick()
                     Assert.Equal(10, gnMainViewSpectraNumber)
                     Assert.Equal(2, gSpectra(10).NumPoints)
+                    Assert.Equal(3, gSpectra(10).GridMaxY)
                     Menu().miViewDiag.PerformClick()
                     Assert.Equal(16, gnMainViewSpectraNumber)
                     Assert.Equal(gVoltage, gDataArray(16, 1))
+                    Assert.Equal(gVoltage, gIndexVal.Diagnostics)
                     For Each view As MenuItem In {Menu().miViewNDI, Menu().miViewExper, Menu().miViewDeriv, Menu().miViewIntegral, Menu().miViewAverage}
                         view.PerformClick()
                         Assert.True(view.Checked)
@@ -137,6 +159,7 @@ Public Class IndexTests
             Run(Sub()
                     Menu().miCalcRatio.Checked = False
                     Menu().miCalcDiag.Checked = False
+                    gAutoScaleOnArray(1) = -1
                 End Sub)
         End Try
     End Sub
@@ -176,6 +199,15 @@ Public Class IndexTests
                     Assert.Equal(0, gSpectra(0).NumPoints)
                 End Sub)
         Next
+        ' Y pressed while a button of the form has the focus.
+        Key("2"c)
+        Run(Sub()
+                Menu().ClearMenu.PerformClick()
+                Dim button As Button = ERASEFORM.DefInstance.Command2
+                GetType(Control).GetMethod("ProcessKeyMessage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(button, {Message.Create(button.Handle, &H102, New IntPtr(AscW("y"c)), IntPtr.Zero)})
+                Assert.False(ERASEFORM.DefInstance.Visible)
+                Assert.Equal(0, gSpectra(0).NumPoints)
+            End Sub)
     End Sub
 
     <Fact>

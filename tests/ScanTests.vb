@@ -126,12 +126,13 @@ Public Class ScanTests
                     Assert.Equal(9, gnMainViewSpectraNumber)
                     Assert.Equal(LightAtPeak(), gDataArray(9, Peak))
                 End Sub)
-            Dim file As String = Spu.Write("reference.spu", Function(i) 1000, Function(i) 800)
+            Dim file As String = Spu.Write("reference.spu", Function(i) If(i = 10, 0, 1000), Function(i) 800)
             Run(Sub()
                     gReferenceFileOn = -1
                     gstrReferenceFileName = file
                     MDIForm1.DefInstance.btnReferenceScan.PerformClick()
                     Assert.Equal(LightAtPeak() / 1000 * 800, gDataArray(9, Peak), 1)
+                    Assert.Equal(0, gDataArray(9, 10))
                 End Sub)
         Finally
             Run(Sub()
