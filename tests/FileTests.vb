@@ -1,5 +1,9 @@
 Public Class FileTests
 
+    Public Sub New()
+        EnsureStarted()
+    End Sub
+
     Private Const Hidden As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
 
     Private Shared Function Menu() As MDIForm1

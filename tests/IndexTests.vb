@@ -1,5 +1,9 @@
 Public Class IndexTests
 
+    Public Sub New()
+        EnsureStarted()
+    End Sub
+
     Private Shared Function Menu() As MDIForm1
         Return MDIForm1.DefInstance
     End Function

@@ -1,5 +1,9 @@
 Public Class ScanTests
 
+    Public Sub New()
+        EnsureStarted()
+    End Sub
+
     ' The stand-in's peak is at pixel 140, over a dark level of 128 counts there.
     Private Const Peak As Integer = 140
     Private Const DarkAtPeak As Single = 128

@@ -2,6 +2,10 @@
 
 Public Class StartTests
 
+    Public Sub New()
+        EnsureStarted()
+    End Sub
+
     <Fact>
     Public Sub StartShowsTheWelcomeAndOpensTheLogAndKineticFilesBesideTheExecutable()
         Assert.Equal("Welcome to UniSpec...ready for DataScan", StartupMessage)

@@ -36,10 +36,11 @@ Public Module Ui
 
     ''' <summary>
     ''' The first start of the program, without Unispec.ini, with the spectrometer stand-in on
-    ''' COM2. It runs when a test first needs the program, not in this module's initializer, which
+    ''' COM2. It runs when a test class is made, before the test touches the program's modules
+    ''' (their chart is then created on the UI thread), not in this module's initializer, which
     ''' the UI thread would wait for.
     ''' </summary>
-    Private Sub EnsureStarted()
+    Public Sub EnsureStarted()
         If mStarted Then Return
         mStarted = True
         mCom2 = Spectrometer("COM2", "7.2")
@@ -208,11 +209,18 @@ Public Module Ui
     End Sub
 
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
-        ' A dialog form shown again, as the DefInstance ones are, is a new dialog.
-        Answered.RemoveWhere(Function(f) Not f.Visible)
         Dim dialog As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible AndAlso Not Answered.Contains(f))
         If dialog Is Nothing Then Return
         Answered.Add(dialog)
+        ' A dialog form shown again, as the DefInstance ones are, is a new dialog, even when it
+        ' is shown again before the next tick.
+        Dim onHide As EventHandler = Nothing
+        onHide = Sub()
+                     If dialog.Visible Then Return
+                     Answered.Remove(dialog)
+                     RemoveHandler dialog.VisibleChanged, onHide
+                 End Sub
+        AddHandler dialog.VisibleChanged, onHide
         Shown.Add(dialog)
         Dim message As FieldInfo = dialog.GetType().GetField("msgbox_text", Hidden)
         Dialogs.Add(If(message Is Nothing, dialog.Text, CStr(message.GetValue(dialog))))
