@@ -726,7 +726,7 @@ End Try
         ' OldDatPoint 0 also puts the old line at the grid's left edge.
         If gSpectra(SPCNum).OldDatPoint = 0 Then Border = gridleft
 
-        ' X = -1 only releases the pen and brush. No marker or readout is drawn.
+        ' X = -1 draws no marker or readout; the pen, brush and font are released at PointsFewer.
         If X = -1 Then
 
 
@@ -738,8 +738,6 @@ End Try
             'undraw the original line
 
 
-            Marker.Dispose()
-            mybrush.Dispose()
         Else
 
 
@@ -905,8 +903,6 @@ End Try
             End If
 
             gMarkerToView = -1
-            Marker.Dispose()
-            mybrush.Dispose()
         End If
 PointsFewer:
         Marker.Dispose()
