@@ -177,16 +177,9 @@ Public Class FileTests
                 Assert.Equal(2 * 1000 + 3 * 60 / 1000 + 1, gDataArray(0, 10), 3)
             End Sub)
         ' A factor that is not a number is refused when its box is left.
-        Dim refused As New List(Of Boolean)
+        Dim refused As List(Of Boolean) = Nothing
         Answer(Fill(Of BiFileMathDlg)(Sub(d) d.btnMath2Trans.PerformClick(), DialogResult.Cancel),
-               Fill(Of TransDlgForm)(Sub(d)
-                                         For Each box As TextBox In {d.ABox, d.BBox, d.CBox}
-                                             Dim number As String = box.Text
-                                             box.Text = "x"
-                                             refused.Add(Not d.ValidateChildren())
-                                             box.Text = number
-                                         Next
-                                     End Sub, DialogResult.Cancel))
+               Fill(Of TransDlgForm)(Sub(d) refused = RefusedNonNumbers(d, d.ABox, d.BBox, d.CBox), DialogResult.Cancel))
         Dim shown As List(Of String) = DialogsOf(Sub() Menu().miPDataTForm.PerformClick())
         Assert.Equal({"Factor A must be a number.", "Factor B must be a number.", "Factor C must be a number."}, shown.Skip(2))
         Assert.Equal({True, True, True}, refused)

@@ -63,15 +63,8 @@ Public Class StartTests
         Assert.Equal(2, gnPort)
 
         ' A coefficient that is not a number is refused when its box is left.
-        Dim refused As New List(Of Boolean)
-        Answer(Fill(Of SysParamDlg)(Sub(d)
-                                        For Each box As TextBox In {d.tbCoefA, d.tbCoefB, d.tbCoefC}
-                                            Dim number As String = box.Text
-                                            box.Text = "x"
-                                            refused.Add(Not d.ValidateChildren())
-                                            box.Text = number
-                                        Next
-                                    End Sub, DialogResult.Cancel))
+        Dim refused As List(Of Boolean) = Nothing
+        Answer(Fill(Of SysParamDlg)(Sub(d) refused = RefusedNonNumbers(d, d.tbCoefA, d.tbCoefB, d.tbCoefC), DialogResult.Cancel))
         Assert.Equal({"System Parameters", "Coefficient A must be a number.", "Coefficient B must be a number.", "Coefficient C must be a number."},
                      DialogsOf(Sub() MDIForm1.DefInstance.miInstrumentParams.PerformClick()))
         Assert.Equal({True, True, True}, refused)

@@ -182,6 +182,21 @@ Public Module Ui
                End Function
     End Function
 
+    ''' <summary>
+    ''' Types text that is not a number into each box in turn, validates the form and puts the
+    ''' number back; says for each box whether the form refused the text.
+    ''' </summary>
+    Public Function RefusedNonNumbers(ByVal form As ContainerControl, ByVal ParamArray boxes() As TextBox) As List(Of Boolean)
+        Dim refused As New List(Of Boolean)
+        For Each box As TextBox In boxes
+            Dim number As String = box.Text
+            box.Text = "x"
+            refused.Add(Not form.ValidateChildren())
+            box.Text = number
+        Next
+        Return refused
+    End Function
+
     ''' <summary>Presses a key on the main window.</summary>
     Public Sub Key(ByVal c As Char)
         Run(Sub() GetType(Form).GetMethod("OnKeyPress", Hidden).Invoke(MDIForm1.DefInstance, {New KeyPressEventArgs(c)}))
