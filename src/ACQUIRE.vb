@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Threading
 Imports System.Text
 
-Partial Module ACQUIRE
+Module ACQUIRE
 
     Private ADData(256) As Int16 ' variable for acquired data.
     ''' <summary>
@@ -104,7 +104,7 @@ Partial Module ACQUIRE
     ''' Scans into slot 8, the dark spectrum that other scans subtract when dark correction is on.
     ''' </summary>
     Sub DarkScan()
-        Dim SPCPtr As Int16, i As Int16
+        Dim SPCPtr As Int16
         Dim lastmsg As String
 
         gDonotzoom = -1
@@ -235,15 +235,11 @@ Partial Module ACQUIRE
     ''' indices and autosaves.
     ''' </summary>
     Sub NextScan()
-        Dim CharDevice As String
         Dim SPCPtr As Int16
         Dim strDate As String
         Dim lNumDigits As Int16
         Dim Lastmsg, strmsg As String
         Dim AutoSaveIsOn As Boolean
-
-        Dim lastGridMinY As Short
-        Dim lastGridMaxY As Short
 
         Lastmsg = ""
         gOLShown = False
@@ -357,8 +353,8 @@ Partial Module ACQUIRE
     ''' Scans into the next of slots 0..7, overwriting the oldest when all are in use.
     ''' </summary>
     Sub OverlayScan()
-        Dim i As Int16, lastGridMaxY As Short, lastGridMinY As Short
-        Dim CharDevice As String, SPCPtr As Int16
+        Dim i As Int16
+        Dim CharDevice As String
         Dim strmsg As String
 
         gOLShown = True
@@ -416,9 +412,6 @@ Partial Module ACQUIRE
     ''' </summary>
     Sub OverlayFile()
         Dim CharDevice As String
-        Dim i As Int16
-        Dim SPCPtr As Int16
-        Dim strmsg As String
 
         gOLShown = True
         gDonotzoom = 0
@@ -487,9 +480,6 @@ Partial Module ACQUIRE
     ''' </summary>
     Sub ReferenceScan()
         Dim i As Int16, SPCPtr As Int16, CharDevice As String
-        Dim InputVal As Int16
-
-        Dim lastGridMaxY As Short, lastGridMinY As Short
         Dim NewDarkCorrectionOn As Short = gDarkCorrectionOn
         Dim strmsg As String
 
@@ -650,17 +640,11 @@ Partial Module ACQUIRE
     ''' </summary>
     Sub DownloadFW()
 
-        Dim EndLoop, i As Int16, CharDevice As String
-        Dim StartUpLimit As Int16
+        Dim i As Int16
         Dim success As Boolean = False
 
-        Dim CardHandle As Int16
-        Dim OldBaud As Int16
-        Dim fastforward As Boolean = False, IfirstLoop As Boolean = True
-        Dim tmpIntTime As Int16, tmpNum2Ave As Int16
-        Dim Lsb, Msb, LsbsNumToAve, MsbsNumToAve, LsbsIntensity, MsbsIntensity, i_I, lastpxlval As Int16
-        Dim mywrkstr As String
-        Dim inptlen As Int16
+        Dim fastforward As Boolean = False
+        Dim Lsb, Msb, LsbsNumToAve, MsbsNumToAve, LsbsIntensity, MsbsIntensity, i_I As Int16
         Dim bytbuffer() As Byte
 
         With SerialPort
@@ -814,7 +798,6 @@ Partial Module ACQUIRE
             bytbffone(0) = CType(LsbsIntensity, Byte)
             SerialPort.Output = bytbffone
             Thread.Sleep(5)
-            lastpxlval = gIntensity
             SerialPort.Close()
 
             Dim secs As Int16
@@ -834,16 +817,14 @@ Partial Module ACQUIRE
     ''' keeps whatever was done before the error.
     ''' </summary>
     Public Sub SerialAcquisition(ByRef aTempArray() As Int32, ByRef aPoints As Int32, ByRef aNumToAverage As Int16)
-        Dim j As Int16, i As Int16
+        Dim i As Int16
         Dim ChT As Int32   'channel timing = time between odd and even channel measurements
         Dim Dir As Int16   'direction = +1 for convergent pair, -1 for divergent pair, 0 for bad pair
         Dim CompensateForPhase As Single   'compensation for phase shift
-        Dim PixnInc As Int16    'number of adjacent pixels used to compensate    
 
         Dim CompVelocity As Single  'Compensation Velocity
         Dim CompAccel As Int32      'Compensation Acceleration
         Dim Valid As Int16      'No. of valid channels with time-of-flight within limits
-        Dim AverageCompensation As Single  'average Comp value computed from phase shift
 
         If gBeepOn Then gSoundPlayer.Play()
         gStartTickCount = Environment.TickCount
@@ -933,11 +914,9 @@ Partial Module ACQUIRE
     End Sub
 
     Public Sub ReadBytes(ByRef temparray() As Int32, ByRef NumPoints As Int32)
-        Dim Ith As Int16
         Dim StartTime As DateTime, EndTime As DateTime
         Dim template(0) As Byte
         Dim fileStream As StreamReader
-        Dim prevGetPacketTime As Int16
 
         Dim WhileToDo As Int16
         Dim ksh As Int32
@@ -1400,7 +1379,6 @@ Partial Module ACQUIRE
             bytestoprocess = DataReceived.Length - 1
 
             If bytestoprocess <= -1 Then Exit Sub
-            Dim curPxlVal As Int32
 
             For Ith = 0 To bytestoprocess    ' traverse array same size as binary data
 
@@ -1651,7 +1629,6 @@ Partial Module ACQUIRE
         Dim MsbsNumToAve As Int16
         Dim LsbsIntensity As Int16
         Dim MsbsIntensity As Int16
-        Dim i_I As Int16
         Dim bytbufferone() As Byte
 
         Dim templine As String
@@ -1731,8 +1708,7 @@ Partial Module ACQUIRE
     ''' signal range would reach 45000.
     ''' </summary>
     Public Sub AutoSetIntegration()
-        Dim CharDevice As String
-        Dim MaxADVal As Single, i As Int16
+        Dim MaxADVal As Single
         Dim lastxaknum2ave As Int16
         Dim strmsgz As String
 

@@ -16,7 +16,6 @@ Module CHART
         '   sets the pen location
         '   creates the scale factor
         Dim lLowWavelength As Single, lHighWavelength As Single
-        Dim ZeroToOne As Boolean
         Dim lBaseLine As Single, lTop As Single
         Dim gele As Short
         Try
@@ -87,7 +86,6 @@ Module CHART
                 ' An exact match on the last wavelength uses the last index directly.
                 gUpperEle = CShort(gSpectra(aSPCNum).NumPoints - 1)
             End If
-            Dim idltaele As Short = CShort(gUpperEle - gLowerEle)
             '   find high and low reflectance
             If lSpread > 100000.0! Then
                 lSpread = 100000.0!
@@ -196,9 +194,6 @@ Module CHART
                         lTop = 0.0001!
                     End If
                 End If
-            End If
-            If (lBaseLine = 0.0! And lTop = 0.0!) Then
-                ZeroToOne = True
             End If
 
             ' Manual scale replaces only the axis bounds. MinY and MaxY below still hold the data
@@ -412,8 +407,6 @@ Module CHART
             ChartYPos = CShort(ChartYPosPct * pbSpectraChart.Height)
             ChartWidth = CShort(ChartWidthPct * pbSpectraChart.Width)
             ChartHeight = CShort(ChartHeightPct * pbSpectraChart.Height)
-            Dim gGridWidthH As Short
-            If (ChartHeight * 2.75) < ChartWidth Then gGridWidthH = CShort(ChartHeight * 2.75) Else gGridWidthH = ChartWidth
             'Here we intialize the left, upper, and  bottom grid pos' to the corner of the chart:CurYpos, ChartXPos
             'These before were updated when a SPC was drawn twice and it is now done before this routene is called
             Dim sName As String, sPath As String, sDrive As String
@@ -424,7 +417,6 @@ Module CHART
             ElseIf (sName <> "" Or sPath <> "") Then
                 sPath = "File: " + sPath
             End If
-            Dim iStartPos As Short = 0
             Dim iStampPos As Short = 0
             ' One text line height, used as the unit for status-line spacing.
             iStampPos = CShort(aGC.MeasureString("0", myFont).Height)
@@ -630,13 +622,11 @@ Module CHART
         Dim myPen As New Pen(Color.Gray)
         Dim myBrush As Brush = New SolidBrush(Color.Black)
         Dim myFont As New Font("Arial", 11, FontStyle.Regular)
-        Dim mynFontHeight As Single
         Dim mynIncrement As Single
         Dim mynPPE As Single
         Dim mynXDelta As Single
         Dim myiTickX As Integer
         Dim mynxpos As Integer
-        Dim mynYPos As Short
         Dim myiV As Short
         Dim myLastDrawnTick As Integer
         Dim myTempString As String
@@ -779,7 +769,6 @@ Module CHART
                     aGC.DrawLine(myPen, _
                         myLastDrawnTick, _
                         gSpectra(aSPCNum).UpperGridPos, myLastDrawnTick, gSpectra(aSPCNum).LowerGridPos)
-                    mynYPos = CShort(Int(Len(Str(Int(gWaveArray(aSPCNum, myiV)))) * mynFontHeight))
                     myTempString = LTrim(Str(mynxpos))
                     aGC.DrawString(myTempString, _
                                     myFont, myBrush, myLastDrawnTick - gGrfx.MeasureString(myTempString, myFont).Width / 2, gSpectra(aSPCNum).LowerGridPos)

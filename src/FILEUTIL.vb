@@ -68,11 +68,9 @@ Module FILEUTIL
 
     Public Sub MakePath(ByRef FileNameIn As String, ByRef FileNameOut As String, ByRef Prefix As String)
 
-        Dim I As Int16, Char1 As String, Char2 As String, Digit As String
+        Dim I As Int16, Digit As String
         FileNameIn = LTrim(RTrim(FileNameIn))
 
-        Char2 = Mid(FileNameIn, 2, 1)
-        Char1 = Mid(FileNameIn, 1, 1)
         For I = 1 To Len(FileNameIn)
             Digit = Mid(FileNameIn, Len(FileNameIn) - I + 1, 1)
             If Digit = "\" Or Digit = ":" Then Exit For
@@ -416,7 +414,6 @@ Module FILEUTIL
                 While strLine IsNot Nothing
                     Dim EqualPos As Int16, bandNum As Int16
                     Dim ItemValue As String, ItemName As String
-                    Dim ReturnStatus As Int16
                     If InStr(strLine, "=") Then
                         EqualPos = InStr(strLine, "=")
                         ItemName = LTrim(RTrim(Left(strLine, EqualPos - 1)))
@@ -442,7 +439,7 @@ Module FILEUTIL
                                 Case "Main Window"
                                     ' Only the main window is set from the ini; the other window
                                     ' keys are accepted with no effect.
-                                    ReturnStatus = SetWindow(ItemValue, MDIForm1.DefInstance)
+                                    SetWindow(ItemValue, MDIForm1.DefInstance)
                                 Case "Menu Window"
                                 Case "Index Window"
                                 Case "Ratio Window"
@@ -664,7 +661,6 @@ Module FILEUTIL
         If gColorOf.Curve = 0 Then
             gColorOf.Curve = gkBLUE
         End If
-        I = gColorOf.Text
 
     End Sub
 

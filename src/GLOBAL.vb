@@ -1,7 +1,6 @@
 Option Explicit On
 
 Imports System
-Imports OpenNETCF.Windows.Forms
 Imports System.Collections
 Imports System.IO
 Imports System.Drawing

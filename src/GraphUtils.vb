@@ -1,6 +1,4 @@
 Module GraphUtils
-    Private Max As Single
-    Private Experimental As Single
 
     Public Sub CalculateIndexValues()
         Dim FunctionName As String = "Index"
@@ -400,10 +398,7 @@ Try
 
 
         gGridWidth = gSpectra(aSPC).RightGridPos - gSpectra(aSPC).LeftGridPos
-        Dim pixPerPt As Single = gGridWidth / numPoints
-        Dim pixPerPtOffsetZero As Single = startScan * pixPerPt
         gridleft = gSpectra(aSPC).LeftGridPos
-        Dim gridleftOffsetZero As Single = gridleft - pixPerPtOffsetZero
         Dim gridRange As Short = gSpectra(aSPC).DatPoint - startScan
         Dim percentToPoint As Single = gridRange / numPoints
         ' The marker x is left + (DatPoint - startScan) / numPoints * width. For example, with
@@ -677,7 +672,6 @@ End Try
             newx = gSpectra(SPCNum).MinX
             newy = gSpectra(SPCNum).MaxX
         End If
-        Dim xrange As Single = newy - newx
         Dim startScan As Short = 0
 
         'find the spectra element at the min x value
@@ -698,10 +692,7 @@ End Try
 
         gGridWidth = gSpectra(SPCNum).RightGridPos - _
                 gSpectra(SPCNum).LeftGridPos
-        Dim pixPerPt As Single = gGridWidth / numPoints
-        Dim pixPerPtOffsetZero As Single = startScan * pixPerPt
         gridleft = gSpectra(SPCNum).LeftGridPos
-        Dim gridleftOffsetZero As Single = gridleft - pixPerPtOffsetZero
         Dim percentToPointOffsetZero As Single = (gSpectra(SPCNum).OldDatPoint - startScan) / numPoints
         ' An old position outside the visible range is drawn at the grid's left edge.
         If percentToPointOffsetZero < 0 Or percentToPointOffsetZero > 1 Then _
@@ -792,7 +783,6 @@ End Try
 
             'in pixels
             NewYPos = CalcYPixPos(gSpectra(SPCNum).DatPoint, SPCNum)
-            Dim Temp As Short
             ' X = -2 draws the marker on a chart that has just become active.
             If X = -2 Then
                 gGrfx.DrawLine(Marker, _
@@ -808,8 +798,6 @@ End Try
                 Else
                     X = gGrfx.MeasureString("000.0 Seconds, 0.000", msFont).Width
                 End If
-
-                Temp = gGrfx.MeasureString("0", msFont).Height
 
                 NewXPos = CType(gSpectra(SPCNum).LeftGridPos + _
                                  ((gSpectra(SPCNum).RightGridPos - gSpectra(SPCNum).LeftGridPos) - _
@@ -834,7 +822,6 @@ End Try
             Else
                 X = gGrfx.MeasureString("000.0 Seconds, 0.000", msFont).Width
             End If
-            Temp = gGrfx.MeasureString("0", msFont).Height
 
             NewXPos = CType(gSpectra(SPCNum).LeftGridPos + _
                              ((gSpectra(SPCNum).RightGridPos - gSpectra(SPCNum).LeftGridPos) - _
@@ -969,10 +956,6 @@ PointsFewer:
 
     Public Sub CalcNewSPCNum(ByRef NewSPCNum As Object, ByRef OldSPCNum As Object)
 
-        Dim NewSPCFormNumber As Short
-
-        NewSPCFormNumber = MATHUTIL.FormFromSPCNum(gnSPCNum)
-
         Select Case gnOnFormX
             Case 0
                 If gStartSPCNum < gnSPCNum Then
@@ -1046,7 +1029,6 @@ PointsFewer:
 
         Dim SPC As Short
         Dim ShiftIndex As Short
-        Dim XDivStr As String
 
 
         'determine if there is enough room to stick this NewSPCNumber on the end
@@ -1090,9 +1072,6 @@ PointsFewer:
             gSpectra(SPC).MinX = gWaveArray(SPC, 0)
 
         Next SPC
-
-
-        XDivStr = "Time (s)"
 
     End Sub
 

@@ -1,5 +1,4 @@
 Imports OpenNETCF
-Imports OpenNETCF.Windows.Forms
 Imports System.Runtime.InteropServices
 
 

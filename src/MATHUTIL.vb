@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Math
-Imports OpenNETCF.Windows.Forms
 
 Module MATHUTIL
 
@@ -523,8 +522,7 @@ Module MATHUTIL
         gSpectra(gnSPCNum).MaxX = gSpectra(1).MaxX
         gSpectra(gnSPCNum).MinX = gSpectra(1).MinX
         gSpectra(gnSPCNum).IntegrationTime = gSpectra(1).IntegrationTime
-        Dim startVal As Integer = 0
-        For i = startVal To gSpectra(gnSPCNum).NumPoints - 1
+        For i = 0 To gSpectra(gnSPCNum).NumPoints - 1
             ' Zero references become 1 so the divisions by gRefArray below cannot divide by zero.
             If gRefArray(1, i) = 0 Then
                 gRefArray(1, i) = 1
@@ -536,8 +534,7 @@ Module MATHUTIL
 
         Select Case MathOp
             Case EUniSpecMath.eAdd
-                Dim startVal1 As Integer = 0
-                For i = startVal1 To gSpectra(gnSPCNum).NumPoints - 1
+                For i = 0 To gSpectra(gnSPCNum).NumPoints - 1
                     ' File 2 is rescaled to file 1's reference (data2 * ref1 / ref2) before
                     ' adding, and the result keeps file 1's reference. Example: data2 200 with
                     ' ref2 400 and ref1 1000 adds 500.
@@ -546,15 +543,13 @@ Module MATHUTIL
                     gRefArray(gnSPCNum, i) = gRefArray(1, i)
                 Next i
             Case EUniSpecMath.eSubtract
-                Dim startVal1 As Integer = 0
-                For i = startVal1 To gSpectra(gnSPCNum).NumPoints - 1
+                For i = 0 To gSpectra(gnSPCNum).NumPoints - 1
                     gDataArray(gnSPCNum, i) = gDataArray(1, i) - gDataArray(2, i) * gRefArray(1, i) / gRefArray(2, i)
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
                     gRefArray(gnSPCNum, i) = gRefArray(1, i)
                 Next i
             Case EUniSpecMath.eMultiply
-                Dim startVal1 As Integer = 0
-                For i = startVal1 To gSpectra(gnSPCNum).NumPoints - 1
+                For i = 0 To gSpectra(gnSPCNum).NumPoints - 1
                     ' Here file 2 enters as the ratio to its own reference, so the product stays
                     ' on file 1's scale.
                     gDataArray(gnSPCNum, i) = gDataArray(1, i) * (gDataArray(2, i) / gRefArray(2, i))
@@ -562,8 +557,7 @@ Module MATHUTIL
                     gRefArray(gnSPCNum, i) = gRefArray(1, i)
                 Next i
             Case EUniSpecMath.eDivide
-                Dim startVal1 As Integer = 0
-                For i = startVal1 To gSpectra(gnSPCNum).NumPoints - 1
+                For i = 0 To gSpectra(gnSPCNum).NumPoints - 1
                     If gDataArray(2, i) <> 0 Then
                         gDataArray(gnSPCNum, i) = gDataArray(1, i) / (gDataArray(2, i) / gRefArray(2, i))
                     Else
@@ -586,8 +580,7 @@ Module MATHUTIL
                         gWaveArray(1, i) = gInstrumentWavelengths(i)
                     Next i
                 End If
-                Dim startVal1 As Integer = 0
-                For i = startVal1 To gSpectra(gnSPCNum).NumPoints - 1
+                For i = 0 To gSpectra(gnSPCNum).NumPoints - 1
                     gDataArray(gnSPCNum, i) = gTransFormA * gDataArray(1, i) + gTransFormB * gDataArray(2, i) * gRefArray(1, i) / gRefArray(2, i) + gTransFormC * gRefArray(1, i)
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
                     gRefArray(gnSPCNum, i) = gRefArray(1, i)

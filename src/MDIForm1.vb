@@ -540,8 +540,6 @@ Public Class MDIForm1
     End Sub
 
     Private Sub MDIForm1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
-        Dim k As Integer
-        k = 0
     End Sub
 
     Private Sub miParams_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miInstrumentParams.Click
@@ -556,13 +554,11 @@ Public Class MDIForm1
     End Sub
 
     Private Sub miNextScan_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miNextScan.Click
-        Dim cKeyPressed As String
         Dim ScanType As Short
 
-        ' ScanType is the character code of the letter in cKeyPressed (78 is "N"). Only ScanType
-        ' is passed on to SelectRoutine.
+        ' ScanType is the character code of the key's letter, which SelectRoutine dispatches on
+        ' (78 is "N").
         ScanType = 78
-        cKeyPressed = "N"
         MDIForm1.DefInstance.Show()
         SelectRoutine(ScanType, Nothing)
 
@@ -582,12 +578,10 @@ Public Class MDIForm1
     End Sub
 
     Private Sub miReferenceScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miReferenceScan.Click
-        Dim cKeyPressed As String
         Dim ScanType As Short
 
 
         ScanType = 82
-        cKeyPressed = "R"
         MDIForm1.DefInstance.Show()
         SelectRoutine(ScanType, Nothing)
 
@@ -619,11 +613,9 @@ Public Class MDIForm1
     End Sub
 
     Private Sub miDarkScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miDarkScan.Click
-        Dim cKeyPressed As String
         Dim ScanType As Short
 
         ScanType = 68
-        cKeyPressed = "D"
         MDIForm1.DefInstance.Show()
         SelectRoutine(ScanType, Nothing)
 
@@ -653,11 +645,9 @@ Public Class MDIForm1
     End Sub
 
     Private Sub miOverlayScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miOverlayScan.Click
-        Dim cKeyPressed As String
         Dim ScanType As Short
 
         ScanType = 79
-        cKeyPressed = "O"
         SelectRoutine(ScanType, Nothing)
 
         SetRawReflectanceAbsorbanceUI()
@@ -1016,11 +1006,9 @@ Public Class MDIForm1
 
 
     Private Sub miReadOverlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miReadOverlay.Click
-        Dim cKeyPressed As String
         Dim ScanType As Short
 
         ScanType = 76
-        cKeyPressed = "L"
         SelectRoutine(ScanType, Nothing)
     End Sub
 
@@ -1060,7 +1048,6 @@ Public Class MDIForm1
     ''' shown. The source slot may first be converted in place, which overwrites its raw values.
     ''' </summary>
     Private Sub miPDataDerivative_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miPDataDerivative.Click
-        Dim mydxdy As Single
         Dim ptr, maxpts, startpts As Short
 
         Try
@@ -1108,7 +1095,7 @@ Public Class MDIForm1
                 End If
 
                 ' The derivative covers points 1 through NumPoints - 2 only.
-                mydxdy = CalcDerivative(gnSPCNum, startpts, maxpts)
+                CalcDerivative(gnSPCNum, startpts, maxpts)
                 ' The two end points copy their neighbours. Example: with 256 points, [0] = [1]
                 ' and [255] = [254].
                 gDerivArray(0) = gDerivArray(1)
@@ -1355,8 +1342,6 @@ Public Class MDIForm1
 
 
     Private Sub SpectraChart_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim k As Integer
-        k = 0
     End Sub
 
 
@@ -1364,19 +1349,13 @@ Public Class MDIForm1
     ''' Any tap turns the cursor on and moves the marker to the tapped x position; y is not used.
     ''' </summary>
     Private Sub SpectraChart_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        Dim xpos, ypos As Integer
-
-
-        xpos = e.X
-        ypos = e.Y
-
         gMouseMarkerActive = True
         gMarkerActive = True
         miViewCursor.Checked = True
         btnCursor.Text = "Cursor On (6)"
 
 
-        MoveMarkerMouse(CShort(gnMainViewSpectraNumber), CInt(xpos))
+        MoveMarkerMouse(CShort(gnMainViewSpectraNumber), e.X)
         pbSpectraChart.Refresh()
 
         Cursor.Current = Cursors.Default
@@ -1679,13 +1658,10 @@ Public Class MDIForm1
         '/* 20041018
         Dim i As Integer
         Dim tempDarkCorrection As Short = gDarkCorrectionOn
-        Dim reg3 As New OpenNETCF.Win32.Registry
 
         Dim key As OpenNETCF.Win32.RegistryKey
         Dim key2 As OpenNETCF.Win32.RegistryKey
         Dim key263 As OpenNETCF.Win32.RegistryKey = OpenNETCF.Win32.Registry.CurrentUser
-
-        Dim subs() As String = key263.GetSubKeyNames
 
         key = key263.OpenSubKey("ControlPanel", True)
         key2 = key.OpenSubKey("Volume", True)
@@ -1718,8 +1694,6 @@ Public Class MDIForm1
                 strBuffer = String.Format("DoSysParamDlg: error showing ports. Err={0}", MyException.Message)
                 DebugLogWriteLine(strBuffer, ETrace.eBreif)
             End Try
-
-            tempStr = Format(gnPort, "COM#:")
 
             ' The list index is the port number minus 1, so gnPort must be between 1 and the
             ' number of listed ports.
@@ -1854,11 +1828,9 @@ Public Class MDIForm1
         ' Static, so the timeout saved when switching off is still held when switching back on.
         ' ACTimeout defaults to 60 if it is absent.
         Static oldACTimeout As UInt32
-        Dim reg3 As New OpenNETCF.Win32.Registry
         Dim key As OpenNETCF.Win32.RegistryKey
         Dim key263 As OpenNETCF.Win32.RegistryKey = OpenNETCF.Win32.Registry.CurrentUser
         Dim hBlightevent As IntPtr
-        Dim result As Integer
 
 
         key = key263.OpenSubKey("ControlPanel\Backlight", True)
@@ -1891,7 +1863,6 @@ Public Class MDIForm1
             '/* create a new PM event and then set it to allow the display policy to take effect
             '/*
             hBlightevent = Bitsy.CreateEvent(IntPtr.Zero, 0, -1, "BackLightChangeEvent")
-            result = Runtime.InteropServices.Marshal.GetLastWin32Error()
             If Not IsNothing(hBlightevent) Then
                 ' Setting and then resetting the named event signals the backlight change.
                 OpenNETCF.Win32.Core.SetEvent(hBlightevent)

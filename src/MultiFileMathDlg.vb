@@ -45,8 +45,6 @@ Public Class MultiFileMathDlg
 
             'set p in the case the path has changed
             p = System.IO.Path.GetDirectoryName(Dlg.FileName)
-            Dim strFileName As String = System.IO.Path.GetFileName(Dlg.FileName)
-
             Dim strFileExt As String = System.IO.Path.GetExtension(Dlg.FileName)
 
             ' The extension is compared in lower case, so ".SPU" is accepted too.

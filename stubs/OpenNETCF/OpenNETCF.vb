@@ -177,10 +177,6 @@ Namespace Win32
             mKey = key
         End Sub
 
-        Public Function GetSubKeyNames() As String()
-            Return mKey.GetSubKeyNames()
-        End Function
-
         Public Function OpenSubKey(ByVal name As String, ByVal writable As Boolean) As RegistryKey
             Dim key As Microsoft.Win32.RegistryKey = mKey.OpenSubKey(name, writable)
             If key Is Nothing Then Return Nothing
