@@ -104,7 +104,7 @@ Module ACQUIRE
     ''' Scans into slot 8, the dark spectrum that other scans subtract when dark correction is on.
     ''' </summary>
     Sub DarkScan()
-        Dim SPCPtr As Int16
+        Dim temporaryAutoScaleValue As Int16
         Dim lastmsg As String
 
         gDonotzoom = -1
@@ -115,14 +115,14 @@ Module ACQUIRE
             GetSpectralData(8)
             If gnValidSpectra = -1 Then
                 ' Autoscale is forced on for the chart showing slot 8 only during this refresh.
-                ' SPCPtr holds the old flag so it can be restored.
-                SPCPtr = gAutoScaleOnArray(FormFromSPCNum(8))
+                ' temporaryAutoScaleValue holds the old flag so it can be restored.
+                temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(8))
                 gAutoScaleOnArray(FormFromSPCNum(8)) = -1
                 gnMainViewSpectraNumber = 8
                 gstrMainViewXLabel = lastmsg
                 gMarkerToView = 8
                 pbSpectraChart.Refresh()
-                gAutoScaleOnArray(FormFromSPCNum(8)) = SPCPtr
+                gAutoScaleOnArray(FormFromSPCNum(8)) = temporaryAutoScaleValue
             End If
         Catch ex As Exception
             Dim strmsg As String
@@ -236,7 +236,7 @@ Module ACQUIRE
     ''' </summary>
     Sub NextScan()
         Dim SPCPtr As Int16
-        Dim strDate As String
+        Dim strIndex As String
         Dim lNumDigits As Int16
         Dim Lastmsg, strmsg As String
         Dim AutoSaveIsOn As Boolean
@@ -249,9 +249,9 @@ Module ACQUIRE
         Try
             If gAutoSaveOn Then
                 gAutoSaveIndex = gAutoSaveIndex + 1
-                strDate = CleanInt(gAutoSaveIndex)
+                strIndex = CleanInt(gAutoSaveIndex)
 
-                lNumDigits = Len(strDate)
+                lNumDigits = Len(strIndex)
                 ' A trailing backslash is removed so the join below adds exactly one.
                 If Right(gstrDefaultDataPath, 1) = "\" Then
                     gstrDefaultDataPath = Left(gstrDefaultDataPath, Len(gstrDefaultDataPath) - 1)
@@ -259,7 +259,7 @@ Module ACQUIRE
 
                 ' The index is padded to five digits. Example: index 42 gives the prefix followed
                 ' by 00042.spu.
-                gstrNameOnly = gAutoSaveNamePrefix & New String("0"c, 5 - lNumDigits) & strDate & ".spu"
+                gstrNameOnly = gAutoSaveNamePrefix & New String("0"c, 5 - lNumDigits) & strIndex & ".spu"
 
                 gAutoSaveFilePath = gstrDefaultDataPath & "\" & gstrNameOnly
                 gstrNameOnly = "File: " & gstrNameOnly
@@ -479,7 +479,7 @@ Module ACQUIRE
     ''' scan is rescaled against the file read into slot 17.
     ''' </summary>
     Sub ReferenceScan()
-        Dim i As Int16, SPCPtr As Int16, CharDevice As String
+        Dim i As Int16, temporaryAutoScaleValue As Int16, CharDevice As String
         Dim NewDarkCorrectionOn As Short = gDarkCorrectionOn
         Dim strmsg As String
 
@@ -527,13 +527,13 @@ Module ACQUIRE
                 End If
 
                 ' Turn off autoscaling on refernce spectra
-                SPCPtr = gAutoScaleOnArray(FormFromSPCNum(9))
+                temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(9))
                 gAutoScaleOnArray(FormFromSPCNum(9)) = -1
                 gnMainViewSpectraNumber = 9
                 gstrMainViewXLabel = CharDevice
                 gMarkerToView = 9
                 pbSpectraChart.Refresh()
-                gAutoScaleOnArray(FormFromSPCNum(9)) = SPCPtr
+                gAutoScaleOnArray(FormFromSPCNum(9)) = temporaryAutoScaleValue
             End If
 
         Catch ex As Exception
@@ -748,10 +748,10 @@ Module ACQUIRE
                 gIntegTime = 40
             End If
 
-            Dim swpaveintgrat As Int16
-            swpaveintgrat = gIntegTime
-            Msb = CType(swpaveintgrat \ NumPts, Int16)
-            Lsb = CType(swpaveintgrat - (Msb * NumPts), Int16)
+            Dim integrationTime As Int16
+            integrationTime = gIntegTime
+            Msb = CType(integrationTime \ NumPts, Int16)
+            Lsb = CType(integrationTime - (Msb * NumPts), Int16)
 
             MsbsNumToAve = CType(gNumToAverage \ NumPts, Int16)
             LsbsNumToAve = CType(gNumToAverage - (MsbsNumToAve * NumPts), Int16)
@@ -915,19 +915,19 @@ Module ACQUIRE
 
     Public Sub ReadBytes(ByRef temparray() As Int32, ByRef NumPoints As Int32)
         Dim StartTime As DateTime, EndTime As DateTime
-        Dim template(0) As Byte
+        Dim scanRequest(0) As Byte
         Dim fileStream As StreamReader
 
         Dim WhileToDo As Int16
         Dim ksh As Int32
 
         GC.Collect()
-        Dim mgs As String
+        Dim msg As String
         Dim TotalMemory As Long
         TotalMemory = GC.GetTotalMemory(False)
 
-        mgs = ("ReadBytes: pre-scan memory allocated= " + CType(TotalMemory, String))
-        DebugLogWriteLineTS(mgs, ETrace.eVerbose)
+        msg = ("ReadBytes: pre-scan memory allocated= " + CType(TotalMemory, String))
+        DebugLogWriteLineTS(msg, ETrace.eVerbose)
 
         Try
 
@@ -1093,8 +1093,8 @@ Module ACQUIRE
                                 Next ksh
                             End If
                         Catch ex As Exception
-                            mgs = String.Format("ReadBytes.FWLoad: error sending S19={0}", ex.ToString)
-                            DebugLogWriteLine(mgs, ETrace.eBreif)
+                            msg = String.Format("ReadBytes.FWLoad: error sending S19={0}", ex.ToString)
+                            DebugLogWriteLine(msg, ETrace.eBreif)
                         Finally
                             ' fileStream stays Nothing when the file was missing, hence the check.
                             If Not IsNothing(fileStream) Then fileStream.Close()
@@ -1165,8 +1165,8 @@ Module ACQUIRE
                 gSerialStatus = ESerialRspStatus.ePending
                 ' A single byte 2 requests the scan. Replies are gathered by SerialPort_ScanByteRx
                 ' for up to 10 s.
-                template(0) = &H2
-                SerialPort.Output = template
+                scanRequest(0) = &H2
+                SerialPort.Output = scanRequest
                 gScanBytesReceived = 0
                 gNexBin = 0
                 gNexByte = 0
@@ -1198,16 +1198,16 @@ Module ACQUIRE
 
             End If 'no init errors
 
-        Catch ooa As OpenNETCF.IO.Serial.CommPortException
-            mgs = String.Format("ReadBytes: Serial port error={0}", [ooa].Message)
-            DebugLogWriteLineTS(mgs, ETrace.eBreif)
+        Catch SerialException As OpenNETCF.IO.Serial.CommPortException
+            msg = String.Format("ReadBytes: Serial port error={0}", SerialException.Message)
+            DebugLogWriteLineTS(msg, ETrace.eBreif)
             gShowSpectra = False
             gstrUserMsg = "Serial port error......on COM:" + CType(gnPort, String)
             gnBadConnection = -1
 
         Catch ex As Exception
-            mgs = String.Format("ReadBytes: error={0}", ex.Message)
-            DebugLogWriteLineTS(mgs, ETrace.eBreif)
+            msg = String.Format("ReadBytes: error={0}", ex.Message)
+            DebugLogWriteLineTS(msg, ETrace.eBreif)
             gShowSpectra = False
             gstrUserMsg = ex.Message + " ..contact Example Instruments"
             gnBadConnection = -1
@@ -1363,10 +1363,10 @@ Module ACQUIRE
             ' Exit Sub inside the Try still runs the Finally, so the lock is released on every
             ' path.
             If pComArrayList.Count < 1 Then Exit Sub
-            Dim mgs As String
+            Dim msg As String
 
-            mgs = String.Format("SP_ScanByteRx: found {0} arrays.", pComArrayList.Count)
-            DebugLogWriteLine(mgs, ETrace.eVerbose)
+            msg = String.Format("SP_ScanByteRx: found {0} arrays.", pComArrayList.Count)
+            DebugLogWriteLine(msg, ETrace.eVerbose)
 
             ' Only the oldest queued chunk is consumed per call. ReadBytes calls this in a loop
             ' with a 1 ms sleep until eDone or 10 s.
@@ -1633,14 +1633,14 @@ Module ACQUIRE
 
         Dim templine As String
 
-        Dim swpaveintgrat As Int16
+        Dim integrationTime As Int16
 
-        swpaveintgrat = gIntegTime
+        integrationTime = gIntegTime
 
         ' NumPts is 256, so this is a high/low byte split. Example: 1000 gives Msb 3 and Lsb 232,
         ' since 3 * 256 + 232 = 1000.
-        Msb = CType(swpaveintgrat \ NumPts, Int16)
-        Lsb = CType(swpaveintgrat - (Msb * NumPts), Int16)
+        Msb = CType(integrationTime \ NumPts, Int16)
+        Lsb = CType(integrationTime - (Msb * NumPts), Int16)
 
         MsbsNumToAve = CType(gNumToAverage \ NumPts, Int16)
         LsbsNumToAve = CType(gNumToAverage - (MsbsNumToAve * NumPts), Int16)
@@ -1709,12 +1709,12 @@ Module ACQUIRE
     ''' </summary>
     Public Sub AutoSetIntegration()
         Dim MaxADVal As Single
-        Dim lastxaknum2ave As Int16
-        Dim strmsgz As String
+        Dim lastNumToAverage As Int16
+        Dim strmsg As String
 
         Try
 
-            lastxaknum2ave = gNumToAverage
+            lastNumToAverage = gNumToAverage
             gNumToAverage = 1
             gIntegTime = 40
 
@@ -1746,7 +1746,7 @@ Module ACQUIRE
 
             ' The user's averaging count is restored, then cut so averages times time stays at or
             ' below 40000, as in SetRequestedScanParams.
-            gNumToAverage = lastxaknum2ave
+            gNumToAverage = lastNumToAverage
 
             If (gNumToAverage * gIntegTime) > 40000 Then
                 gNumToAverage = CType(40000 / gIntegTime, Short)
@@ -1756,10 +1756,10 @@ Module ACQUIRE
 
 
         Catch ex As Exception
-            gNumToAverage = lastxaknum2ave
-            strmsgz = String.Format("{0} Error doing auto set integration. Retry Preferences Dialog.", ex.Message)
-            DebugLogWriteLine(strmsgz + "Scan params probably not sent.", ETrace.eBreif)
-            MsgBox(strmsgz, MsgBoxStyle.Exclamation, "UniSpec")
+            gNumToAverage = lastNumToAverage
+            strmsg = String.Format("{0} Error doing auto set integration. Retry Preferences Dialog.", ex.Message)
+            DebugLogWriteLine(strmsg + "Scan params probably not sent.", ETrace.eBreif)
+            MsgBox(strmsg, MsgBoxStyle.Exclamation, "UniSpec")
         Finally
             ' WriteIni runs on success and on failure alike.
             WriteIni()
@@ -1776,18 +1776,18 @@ Module ACQUIRE
     ''' awaited.
     ''' </summary>
     Private Sub CAL_Clear()
-        Dim mgs As String
+        Dim msg As String
 
         Try
             System.Threading.Monitor.Enter(pComArrayList)
 
-            mgs = String.Format(" CAL_Clear: discarding {0} arrays", (pComArrayList.Count))
-            DebugLogWriteLine(mgs, ETrace.eVerbose)
+            msg = String.Format(" CAL_Clear: discarding {0} arrays", (pComArrayList.Count))
+            DebugLogWriteLine(msg, ETrace.eVerbose)
             pComArrayList.Clear()
 
         Catch ex As Exception
-            mgs = String.Format("CAL_Clear: err={0}", ex.Message)
-            DebugLogWriteLine(mgs, ETrace.eBreif)
+            msg = String.Format("CAL_Clear: err={0}", ex.Message)
+            DebugLogWriteLine(msg, ETrace.eBreif)
 
         Finally
             System.Threading.Monitor.Exit(pComArrayList)
@@ -1803,10 +1803,10 @@ Module ACQUIRE
     Private Function CAL_WaitFor(ByVal aTarget As Byte, ByVal aTOms As Int32) As Boolean
         Dim bRetval As Boolean = False
         Dim StartTime As DateTime, EndTime As DateTime
-        Dim mgs As String
-        Dim i As Int32, artyCnt As Int32
-        Dim als() As Byte
-        Dim j As Int32, bombcnt As Int32
+        Dim msg As String
+        Dim i As Int32, arrayCount As Int32
+        Dim rxArray() As Byte
+        Dim j As Int32, byteCount As Int32
 
         StartTime = DateTime.Now
         EndTime = StartTime.AddMilliseconds(aTOms)
@@ -1818,20 +1818,20 @@ Module ACQUIRE
 
                 Try
                     System.Threading.Monitor.Enter(pComArrayList)
-                    artyCnt = pComArrayList.Count
+                    arrayCount = pComArrayList.Count
 
-                    If artyCnt > 0 Then ' got something
-                        For i = 0 To artyCnt - 1
-                            als = CType(pComArrayList(i), Byte())
-                            bombcnt = als.Length
-                            If bombcnt > 0 Then
+                    If arrayCount > 0 Then ' got something
+                        For i = 0 To arrayCount - 1
+                            rxArray = CType(pComArrayList(i), Byte())
+                            byteCount = rxArray.Length
+                            If byteCount > 0 Then
 
-                                For j = 0 To bombcnt - 1
-                                    If als(j) = aTarget Then
+                                For j = 0 To byteCount - 1
+                                    If rxArray(j) = aTarget Then
                                         gSerialStatus = ESerialRspStatus.eDone
                                         bRetval = True
-                                        mgs = String.Format("CAL_WaitFor: found ................. target={0}", Chr(aTarget))
-                                        DebugLogWriteLine(mgs, ETrace.eVerbose)
+                                        msg = String.Format("CAL_WaitFor: found ................. target={0}", Chr(aTarget))
+                                        DebugLogWriteLine(msg, ETrace.eVerbose)
                                         Exit For
                                     End If
                                 Next j
@@ -1843,8 +1843,8 @@ Module ACQUIRE
                     End If
 
                 Catch ex As Exception
-                    mgs = String.Format("CAL_WaitFor: err={0}", ex.Message)
-                    DebugLogWriteLine(mgs, ETrace.eBreif)
+                    msg = String.Format("CAL_WaitFor: err={0}", ex.Message)
+                    DebugLogWriteLine(msg, ETrace.eBreif)
                 Finally
                     System.Threading.Monitor.Exit(pComArrayList)
                 End Try
@@ -1856,13 +1856,13 @@ Module ACQUIRE
             Loop
 
 
-        Catch ex5 As OpenNETCF.IO.Serial.CommPortException
-            mgs = String.Format("CAL_WaitFor: Serial port err={0}", ex5.Message)
-            DebugLogWriteLine(mgs, ETrace.eBreif)
+        Catch ex As OpenNETCF.IO.Serial.CommPortException
+            msg = String.Format("CAL_WaitFor: Serial port err={0}", ex.Message)
+            DebugLogWriteLine(msg, ETrace.eBreif)
 
         Catch ex As Exception
-            mgs = String.Format("CAL_WaitFor: err={0}", ex.Message)
-            DebugLogWriteLine(mgs, ETrace.eBreif)
+            msg = String.Format("CAL_WaitFor: err={0}", ex.Message)
+            DebugLogWriteLine(msg, ETrace.eBreif)
 
         End Try
 
@@ -1875,8 +1875,8 @@ Module ACQUIRE
     Private Function CAL_WaitForAny(ByVal aTOms As Integer) As Boolean
         Dim bRetval As Boolean = False
         Dim StartTime As DateTime, EndTime As DateTime
-        Dim mgs As String
-        Dim itcnt As Int32
+        Dim msg As String
+        Dim arrayCount As Int32
 
         StartTime = DateTime.Now
         EndTime = StartTime.AddMilliseconds(aTOms)
@@ -1886,18 +1886,18 @@ Module ACQUIRE
             Try
 
                 System.Threading.Monitor.Enter(pComArrayList)
-                itcnt = pComArrayList.Count
+                arrayCount = pComArrayList.Count
 
-                If itcnt > 0 Then
+                If arrayCount > 0 Then
                     gSerialStatus = ESerialRspStatus.eDone
                     bRetval = True
-                    mgs = String.Format("CAL_WaitForAny: found {0} arrays.", itcnt)
-                    DebugLogWriteLine(mgs, ETrace.eVerbose)
+                    msg = String.Format("CAL_WaitForAny: found {0} arrays.", arrayCount)
+                    DebugLogWriteLine(msg, ETrace.eVerbose)
                 End If
 
             Catch ex As Exception
-                mgs = String.Format("CAL_WaitForAny: err={0}", ex.Message)
-                DebugLogWriteLine(mgs, ETrace.eBreif)
+                msg = String.Format("CAL_WaitForAny: err={0}", ex.Message)
+                DebugLogWriteLine(msg, ETrace.eBreif)
             Finally
                 System.Threading.Monitor.Exit(pComArrayList)
             End Try

@@ -20,22 +20,22 @@ Public Class BiFileMathDlg
         ' handler.
         Me.btnMath2Cancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
 
-        Dim myScreenCenterX, myScreenCenterY As Integer
-        Dim myScreenSize As System.Drawing.Size
+        Dim myCursorX, myCursorY As Integer
+        Dim myParentSize As System.Drawing.Size
 
 
-        myScreenSize = MDIForm1.DefInstance.Size
+        myParentSize = MDIForm1.DefInstance.Size
         ' Centres on the main form's size, not its position. With Option Strict Off the Double
         ' result is rounded to Integer: width 1024 and dialog 570 give 512 - 285 = 227.
-        Me.Location = New System.Drawing.Point(myScreenSize.Width / 2 - Me.Size.Width / 2, myScreenSize.Height / 2 - Me.Size.Height / 2)
+        Me.Location = New System.Drawing.Point(myParentSize.Width / 2 - Me.Size.Width / 2, myParentSize.Height / 2 - Me.Size.Height / 2)
 
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
         ' Places the cursor from the Cancel button's coordinates plus 10 pixels on each axis.
-        myScreenCenterX = Me.Left + Me.btnMath2Cancel.Left + 10
-        myScreenCenterY = Me.Top + Me.btnMath2Cancel.Bottom + 10
-        Call Bitsy.SetCursorPos(myScreenCenterX, myScreenCenterY)
+        myCursorX = Me.Left + Me.btnMath2Cancel.Left + 10
+        myCursorY = Me.Top + Me.btnMath2Cancel.Bottom + 10
+        Call Bitsy.SetCursorPos(myCursorX, myCursorY)
 
         ' A Short field starts at 0, so 0 means no type has been chosen yet and Raw becomes the
         ' default.

@@ -705,7 +705,7 @@ Module CHART
             End If
 
             '   calculate offset needed to move first element to x=0
-            Dim gLeftGridPosMinusOffset As Integer = CInt((gLowerEle - 1) / idltaele * gGridWidth)
+            Dim lLeftGridPosMinusOffset As Integer = CInt((gLowerEle - 1) / idltaele * gGridWidth)
             '
             'first element lies exactly on a tick
             If gWaveArray(aSPCNum, myiV) = (myiTickX - 1) * mynXDelta Then
@@ -759,7 +759,7 @@ Module CHART
                     mynIncrement = 0.0!
                 End If
                 ' Record last tick
-                myLastDrawnTick = CInt(((myiV - 1 - mynIncrement) / idltaele * gGridWidth) + gSpectra(aSPCNum).LeftGridPos - gLeftGridPosMinusOffset + 1)
+                myLastDrawnTick = CInt(((myiV - 1 - mynIncrement) / idltaele * gGridWidth) + gSpectra(aSPCNum).LeftGridPos - lLeftGridPosMinusOffset + 1)
                 ' Ticks are ascending, so the first one past the right edge ends the loop.
                 If myLastDrawnTick > gSpectra(aSPCNum).RightGridPos Then
                     Exit For
@@ -870,25 +870,25 @@ Module CHART
             End If
             'Igrid is the y axis position
             ChartYPos = gSpectra(aSPCNum).UpperGridPos ' how and why are you calibrating to the upperGrid position?-----
-            Dim lDummy As Single = lData
-            WriteNumber(aGC, lDummy, lData, lBase)
+            Dim lLabelValue As Single = lData
+            WriteNumber(aGC, lLabelValue, lData, lBase)
             ChartYPos = CShort(EightyPctPos - myOFFSET)
             ' Example: base 0, top 2 gives 1.6 on the 80% line.
-            lDummy = lBase + (lData - lBase) * 0.8
-            WriteNumber(aGC, lDummy, lData, lBase)
+            lLabelValue = lBase + (lData - lBase) * 0.8
+            WriteNumber(aGC, lLabelValue, lData, lBase)
             ChartYPos = CShort(SixtyPctPos - myOFFSET)
-            lDummy = lBase + (lData - lBase) * 0.6
-            WriteNumber(aGC, lDummy, lData, lBase)
+            lLabelValue = lBase + (lData - lBase) * 0.6
+            WriteNumber(aGC, lLabelValue, lData, lBase)
             ChartYPos = CShort(FourtyPctPos - myOFFSET)
-            lDummy = lBase + (lData - lBase) * 0.4
-            WriteNumber(aGC, lDummy, lData, lBase)
+            lLabelValue = lBase + (lData - lBase) * 0.4
+            WriteNumber(aGC, lLabelValue, lData, lBase)
             ChartYPos = CShort(TwentyPctPos - myOFFSET)
-            lDummy = lBase + (lData - lBase) * 0.2
-            WriteNumber(aGC, lDummy, lData, lBase)
+            lLabelValue = lBase + (lData - lBase) * 0.2
+            WriteNumber(aGC, lLabelValue, lData, lBase)
             'Ipos is where the lower axis is
             ChartYPos = CShort(gSpectra(aSPCNum).LowerGridPos - myOFFSET * 1.8)
-            lDummy = lBase
-            WriteNumber(aGC, lDummy, lData, lBase)
+            lLabelValue = lBase
+            WriteNumber(aGC, lLabelValue, lData, lBase)
         Catch e As Exception
             Throw New Exception("LabelYAxis", e)
         Finally

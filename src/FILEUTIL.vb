@@ -244,14 +244,13 @@ Module FILEUTIL
         Try
             ' The ten header lines must be read in the order WriteHeader writes them: File,
             ' Remarks, Time, Limits, Environment, Minimum, Maximum, Integration, Number Scans,
-            ' then a blank line. The local names here are one line out of step with that order.
-            ' The fourth line, held in Environment, is the Limits line that ParseLimits expects.
-            Dim limits As String = aSR.ReadLine                   ' read in the header for the SPC file
-            Dim Title As String = aSR.ReadLine
+            ' then a blank line.
+            Dim FileName As String = aSR.ReadLine                   ' read in the header for the SPC file
             Dim Remarks As String = aSR.ReadLine
-            Dim Environment As String = aSR.ReadLine
-            Call ParseLimits(Environment)
             Dim Time As String = aSR.ReadLine
+            Dim limits As String = aSR.ReadLine
+            Call ParseLimits(limits)
+            Dim Environment As String = aSR.ReadLine
             Dim minimum As String = aSR.ReadLine
             Call ParseMinimum(minimum)
             Dim maximum As String = aSR.ReadLine
@@ -1077,7 +1076,7 @@ Module FILEUTIL
 
     Public Sub WriteHeader(ByRef SPCNum As Int16, ByRef aSW As StreamWriter, ByRef astrComment As String)
 
-        Dim I As Int16, Index As Int16
+        Dim I As Int16, MaxIndex As Int16
         Dim max As Single
         Dim min As Single
 
@@ -1085,7 +1084,7 @@ Module FILEUTIL
         Dim StrP As String
         Dim StrS As String
         Dim strMinX, strMaxX, st As String
-        Dim Nchar As Int16
+        Dim MinIndex As Int16
 
         ' DateString has the form mm-dd-yyyy; replacing characters 3 and 6 gives mm/dd/yyyy.
         StrT = DateString
@@ -1093,17 +1092,17 @@ Module FILEUTIL
         Mid$(StrT, 6, 1) = "/"
         min = gDataArray(SPCNum, 0)
         max = gDataArray(SPCNum, 0)
-        ' Index and Nchar end as the positions of the largest and smallest data values. Both stay
-        ' 0 when the first point is the extreme. With NumPoints 0 the loop does not run, and min
-        ' and max are the value at position 0.
+        ' MaxIndex and MinIndex end as the positions of the largest and smallest data values. Both
+        ' stay 0 when the first point is the extreme. With NumPoints 0 the loop does not run, and
+        ' min and max are the value at position 0.
         For I = 0 To gSpectra(SPCNum).NumPoints - 1
             If gDataArray(SPCNum, I) > max Then
                 max = gDataArray(SPCNum, I)
-                Index = I
+                MaxIndex = I
             Else
                 If gDataArray(SPCNum, I) < min Then
                     min = gDataArray(SPCNum, I)
-                    Nchar = I
+                    MinIndex = I
                 End If
             End If
         Next I
@@ -1116,9 +1115,9 @@ Module FILEUTIL
         End If
         ' Adding 0.05 and cutting one digit after the "." rounds to one decimal place. Example:
         ' 512.37 becomes " 512.42", then " 512.4".
-        StrS = Str$(gWaveArray(SPCNum, Nchar) + 0.05)
+        StrS = Str$(gWaveArray(SPCNum, MinIndex) + 0.05)
         strMinX = Left(StrS, InStr(StrS, ".") + 1) & st
-        StrP = Str$(gWaveArray(SPCNum, Index) + 0.05)
+        StrP = Str$(gWaveArray(SPCNum, MaxIndex) + 0.05)
         strMaxX = Left(StrP, InStr(StrP, ".") + 1) & st
 
         Try

@@ -416,7 +416,7 @@ Try
 
         Dim currStr As String
         Dim aY As Short = 0
-        Dim SPCType As String
+        Dim strUnits As String
         Dim TextWidth As Integer
 
         If aSPC < 8 Then
@@ -462,8 +462,8 @@ Try
             temp = gDataArray(aSPC, gSpectra(aSPC).DatPoint)
         End If
 
-        SPCType = ""
-        currStr = CHART.FormatNumber(temp, SPCType)
+        strUnits = ""
+        currStr = CHART.FormatNumber(temp, strUnits)
         aG.DrawString(currStr, msFont, mybrush, aX, aY)
         aX = aX + aG.MeasureString(currStr, msFont).Width
 
@@ -631,7 +631,7 @@ End Try
         'Make me a pen to draw the marker
         Dim Marker As New Pen(Color.Black)
         Dim msFont As New Font("Arial", 8, FontStyle.Regular)
-        Dim MarkerPenWidth As Short
+        Dim MarkerXPos As Short
         Dim aX As Short
         Dim mybrush As Brush = New SolidBrush(Color.Black)
         Dim Border As Short
@@ -757,8 +757,8 @@ End Try
                     If X >= gSpectra(SPCNum).LeftGridPos And _
                         X <= gSpectra(SPCNum).RightGridPos Then
 
-                        MarkerPenWidth = CType(X, Short)
-                        gSpectra(SPCNum).DatPoint = CType(startScan + ((MarkerPenWidth - gSpectra(SPCNum).LeftGridPos) / gGridWidth) * numPoints, Short)
+                        MarkerXPos = CType(X, Short)
+                        gSpectra(SPCNum).DatPoint = CType(startScan + ((MarkerXPos - gSpectra(SPCNum).LeftGridPos) / gGridWidth) * numPoints, Short)
 
                     End If
                 Case Else
@@ -834,26 +834,26 @@ End Try
             ' declare the variable justincase...
             Dim PrintX As Short
             Dim PrintY As Short
-            Dim Spctype As String
+            Dim currStr As String
             PrintX = NewXPos
             PrintY = NewYPos
 
-            Spctype = gWaveArray(SPCNum, gSpectra(SPCNum).DatPoint)
+            currStr = gWaveArray(SPCNum, gSpectra(SPCNum).DatPoint)
             'print the original layer to the screen
 
-            gGrfx.DrawString(Spctype, msFont, mybrush, PrintX, PrintY)
+            gGrfx.DrawString(currStr, msFont, mybrush, PrintX, PrintY)
             'redeclare Printx since it changes
-            PrintX = CType(PrintX + gGrfx.MeasureString(Spctype, msFont).Width, Short)
+            PrintX = CType(PrintX + gGrfx.MeasureString(currStr, msFont).Width, Short)
 
             If SPCNum < 10 Then
-                Spctype = "nm, "
+                currStr = "nm, "
             Else
-                Spctype = "Seconds, "
+                currStr = "Seconds, "
             End If
 
-            gGrfx.DrawString(Spctype, msFont, mybrush, PrintX, PrintY)
+            gGrfx.DrawString(currStr, msFont, mybrush, PrintX, PrintY)
             'redeclare Printx since it changes
-            PrintX = CType(PrintX + gGrfx.MeasureString(Spctype, msFont).Width, Short)
+            PrintX = CType(PrintX + gGrfx.MeasureString(currStr, msFont).Width, Short)
 
             Dim num As Single
             ' As in ShowMarker, reflectance here divides by spectrum 9, and absorbance is log10(1
@@ -876,17 +876,17 @@ End Try
                 num = gDataArray(SPCNum, gSpectra(SPCNum).DatPoint)
             End If
 
-            Spctype = ""
-            Spctype = CHART.FormatNumber(num, Spctype)
-            gGrfx.DrawString(Spctype, msFont, mybrush, PrintX, PrintY)
+            currStr = ""
+            currStr = CHART.FormatNumber(num, currStr)
+            gGrfx.DrawString(currStr, msFont, mybrush, PrintX, PrintY)
             'redeclare Printx since it changes
-            PrintX = CType(PrintX + gGrfx.MeasureString(Spctype, msFont).Width, Int16)
+            PrintX = CType(PrintX + gGrfx.MeasureString(currStr, msFont).Width, Int16)
 
             If SPCNum < 10 Then
-                Spctype = ", Pixel=" + CleanInt(gSpectra(SPCNum).DatPoint + 1)
-                gGrfx.DrawString(Spctype, msFont, mybrush, PrintX, PrintY)
+                currStr = ", Pixel=" + CleanInt(gSpectra(SPCNum).DatPoint + 1)
+                gGrfx.DrawString(currStr, msFont, mybrush, PrintX, PrintY)
                 'redeclare Printx since it changes
-                PrintX = CType(PrintX + gGrfx.MeasureString(Spctype, msFont).Width, Int16)
+                PrintX = CType(PrintX + gGrfx.MeasureString(currStr, msFont).Width, Int16)
             End If
 
             gMarkerToView = -1

@@ -260,8 +260,7 @@ Module MATHUTIL
         'gBandEndArray().  Integrate returns the integral and
         'AverageVal returns the average reflectivity over the range given.
         Dim Sum As Single
-        Dim Junk As Short
-        Dim NumPoints, i, Start As Short
+        Dim NumPoints, i As Short
         Dim WavEnd, WavSt As Short
 		
         ' A band number of -1 returns 0 and leaves AverageVal as the caller passed it.
@@ -324,12 +323,9 @@ Module MATHUTIL
             WavEnd = WavSt
         End If
 
-        Start = WavSt
-        NumPoints = WavEnd
-
         ' The sum is of raw sample values, not values times spacing, so the result is in units of
         ' samples.
-        For i = Start To NumPoints
+        For i = WavSt To WavEnd
             Sum = Sum + gDataArray(SPCNum, i)
         Next i
 
@@ -342,11 +338,11 @@ Module MATHUTIL
         'Correct for end of band
         Integrate = Integrate - ((gWaveArray(SPCNum, WavEnd) + gWaveArray(SPCNum, WavEnd + 1)) / 2 - gBandEndArray(BandNumber)) / (gWaveArray(SPCNum, WavEnd + 1) - gWaveArray(SPCNum, WavEnd - 1)) * 2 * gDataArray(SPCNum, WavEnd)
 
-        ' Junk is the inclusive point count, so WavSt 10 and WavEnd 14 average five samples.
+        ' NumPoints is the inclusive point count, so WavSt 10 and WavEnd 14 average five samples.
         ' AverageVal divides the uncorrected Sum and so ignores the edge corrections.
-        Junk = WavEnd - WavSt + 1
-        If Junk > 0 Then
-            AverageVal = Sum / Junk
+        NumPoints = WavEnd - WavSt + 1
+        If NumPoints > 0 Then
+            AverageVal = Sum / NumPoints
         Else
             AverageVal = 0
         End If

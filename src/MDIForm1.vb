@@ -107,17 +107,17 @@ Public Class MDIForm1
     ''' and 10 through 16 the kinetic index charts.
     ''' </summary>
     Private Sub MDIForm1_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Dim nnreqSuppertedPts As Short = 257
+        Dim nSupportedPts As Short = 257
         Dim nNumberofSpectra As Short = 18
 
 
         ReDim gSpectra(nNumberofSpectra)
-        ReDim gValY(nnreqSuppertedPts)
-        ReDim gDerivArray(nnreqSuppertedPts)
+        ReDim gValY(nSupportedPts)
+        ReDim gDerivArray(nSupportedPts)
 
-        ReDim gRefArray(nNumberofSpectra, nnreqSuppertedPts)
-        ReDim gDataArray(nNumberofSpectra, nnreqSuppertedPts)
-        ReDim gWaveArray(nNumberofSpectra, nnreqSuppertedPts)
+        ReDim gRefArray(nNumberofSpectra, nSupportedPts)
+        ReDim gDataArray(nNumberofSpectra, nSupportedPts)
+        ReDim gWaveArray(nNumberofSpectra, nSupportedPts)
         ReDim gInstrumentWavelengths(256)
         ReDim gUseAverage(3)
         ' Indices 0..7 are the eight chart views edited in the preferences dialog.
@@ -126,7 +126,7 @@ Public Class MDIForm1
         ReDim gManScaleMaxYArray(8)
 
         ReDim gFormSPCArray(7)
-        ReDim gTemparray(nnreqSuppertedPts)
+        ReDim gTemparray(nSupportedPts)
 
         Try
             ' Data and log files live beside the executable. If that path cannot be read, the
@@ -1661,9 +1661,9 @@ Public Class MDIForm1
 
         Dim key As OpenNETCF.Win32.RegistryKey
         Dim key2 As OpenNETCF.Win32.RegistryKey
-        Dim key263 As OpenNETCF.Win32.RegistryKey = OpenNETCF.Win32.Registry.CurrentUser
+        Dim currentUserKey As OpenNETCF.Win32.RegistryKey = OpenNETCF.Win32.Registry.CurrentUser
 
-        key = key263.OpenSubKey("ControlPanel", True)
+        key = currentUserKey.OpenSubKey("ControlPanel", True)
         key2 = key.OpenSubKey("Volume", True)
 
         Cursor.Current = Cursors.WaitCursor
@@ -1737,15 +1737,15 @@ Public Class MDIForm1
 
             '/* only retrieve the port digits
             strPortDigit = tempStr.Substring(3, tempStr.IndexOf(":") - 3)
-            Dim myShort As Short
+            Dim portNumber As Short
 
             Try
 
-                myShort = CType(strPortDigit, Short)
+                portNumber = CType(strPortDigit, Short)
                 '/* check to see if user set to different com port
-                If gnPort <> myShort Then
+                If gnPort <> portNumber Then
                     ' The port is set up again only when the number has changed.
-                    gnPort = myShort
+                    gnPort = portNumber
 
 
                     SetDefCommParams(gnPort)
@@ -1806,14 +1806,14 @@ Public Class MDIForm1
 
     Private Sub miTopics_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miTopics.Click
 
-        Dim myStrverzel As Byte()
+        Dim startupInfo As Byte()
         Dim procInfo As ProcessInfo
 
-        ReDim myStrverzel(128)
+        ReDim startupInfo(128)
         procInfo = New ProcessInfo
 
         ' Opens the help page beside the executable in peghelp.exe; the result is not checked.
-        Bitsy.CreateProcess("peghelp.exe", gstrAppPath & "\DalvoDorHelp.htm", IntPtr.Zero, IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, myStrverzel, procInfo)
+        Bitsy.CreateProcess("peghelp.exe", gstrAppPath & "\DalvoDorHelp.htm", IntPtr.Zero, IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, startupInfo, procInfo)
         Bitsy.CloseHandle(procInfo.hProcess)
         Bitsy.CloseHandle(procInfo.hThread)
 
@@ -1829,11 +1829,11 @@ Public Class MDIForm1
         ' ACTimeout defaults to 60 if it is absent.
         Static oldACTimeout As UInt32
         Dim key As OpenNETCF.Win32.RegistryKey
-        Dim key263 As OpenNETCF.Win32.RegistryKey = OpenNETCF.Win32.Registry.CurrentUser
+        Dim currentUserKey As OpenNETCF.Win32.RegistryKey = OpenNETCF.Win32.Registry.CurrentUser
         Dim hBlightevent As IntPtr
 
 
-        key = key263.OpenSubKey("ControlPanel\Backlight", True)
+        key = currentUserKey.OpenSubKey("ControlPanel\Backlight", True)
 
         Try
 

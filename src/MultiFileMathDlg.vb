@@ -5,7 +5,7 @@ Imports VB = Microsoft.VisualBasic
 
 Public Class MultiFileMathDlg
 
-    Private p As String
+    Private strLastPath As String
 
     Public Sub New()
         MyBase.New()
@@ -14,10 +14,10 @@ Public Class MultiFileMathDlg
 
         btnMFileCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
 
-        Dim screenSize As Size = MDIForm1.DefInstance.Size
+        Dim parentSize As Size = MDIForm1.DefInstance.Size
         Dim myFormSize As Size = Me.Size
         ' Centers on the main form, e.g. width 640 and form 578 give X = 320 - 289 = 31.
-        Me.Location = New Point(screenSize.Width / 2 - myFormSize.Width / 2, screenSize.Height / 2 - myFormSize.Height / 2)
+        Me.Location = New Point(parentSize.Width / 2 - myFormSize.Width / 2, parentSize.Height / 2 - myFormSize.Height / 2)
         Cursor.Current = Cursors.Default
         Dim MFileCancelPositionX As Integer = Me.Left + btnMFileCancel.Left + 10
         Dim MFileCancelPositionY As Integer = Me.Top + btnMFileCancel.Bottom + 10
@@ -33,18 +33,18 @@ Public Class MultiFileMathDlg
 
         ' An empty string also equals Nothing here, so the first browse opens the default path and
         ' later ones reopen the last chosen directory.
-        If p = Nothing Then
+        If strLastPath = Nothing Then
             Dlg.InitialDirectory = gstrDefaultDataPath
         Else
-            Dlg.InitialDirectory = p
+            Dlg.InitialDirectory = strLastPath
         End If
         'file must be a .spu file
         Dlg.Filter = "UniSpec Files (*.spu)|*.spu"
 
         If Dlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
 
-            'set p in the case the path has changed
-            p = System.IO.Path.GetDirectoryName(Dlg.FileName)
+            'set strLastPath in the case the path has changed
+            strLastPath = System.IO.Path.GetDirectoryName(Dlg.FileName)
             Dim strFileExt As String = System.IO.Path.GetExtension(Dlg.FileName)
 
             ' The extension is compared in lower case, so ".SPU" is accepted too.
