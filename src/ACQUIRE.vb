@@ -49,25 +49,25 @@ Module ACQUIRE
         gNumOverlays = 0
         Dim SPCPtr As Int16, i As Int16
 
-        For SPCPtr = 0 To 9
+        For SPCPtr = 0 To gkRefSPCNum
             For i = 0 To gSpectra(SPCPtr).NumPoints - 1
                 gDataArray(SPCPtr, i) = 0
             Next i
         Next SPCPtr
         ' -1 makes the next NextScan reset the element counters and the elapsed-time origin.
         gIndexReset = -1
-        For SPCPtr = 0 To 16
+        For SPCPtr = 0 To gkDiagnosticsSPCNum
             gSpectra(SPCPtr).NumPoints = 0
         Next SPCPtr
         ' Form 0 shows slot 0, and the other forms show slots 10 to 16.
-        gFormSPCArray(0) = 0
-        gFormSPCArray(1) = 10
-        gFormSPCArray(2) = 11
-        gFormSPCArray(6) = 12
-        gFormSPCArray(3) = 13
-        gFormSPCArray(4) = 14
-        gFormSPCArray(5) = 15
-        gFormSPCArray(7) = 16
+        gFormSPCArray(gkOnmdiform1) = 0
+        gFormSPCArray(gkOnRatioForm) = gkRatioSPCNum
+        gFormSPCArray(gkOnNormDiffForm) = gkNormDiffSPCNum
+        gFormSPCArray(gkOnExperimentalForm) = gkExperimentalSPCNum
+        gFormSPCArray(gkOnDerivativeForm) = gkDerivativeSPCNum
+        gFormSPCArray(gkOnIntegralForm) = gkIntegralSPCNum
+        gFormSPCArray(gkOnAverageForm) = gkAverageSPCNum
+        gFormSPCArray(gkOnDiagnosticsForm) = gkDiagnosticsSPCNum
     End Sub
 
     Sub CopySpectraType(ByRef SPCSource As Int16, ByRef SPCDest As Int16)
@@ -112,17 +112,17 @@ Module ACQUIRE
 
 
         Try
-            GetSpectralData(8)
+            GetSpectralData(gkDarkSPCNum)
             If gnValidSpectra = -1 Then
                 ' Autoscale is forced on for the chart showing slot 8 only during this refresh.
                 ' temporaryAutoScaleValue holds the old flag so it can be restored.
-                temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(8))
-                gAutoScaleOnArray(FormFromSPCNum(8)) = -1
-                gnMainViewSpectraNumber = 8
+                temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(gkDarkSPCNum))
+                gAutoScaleOnArray(FormFromSPCNum(gkDarkSPCNum)) = -1
+                gnMainViewSpectraNumber = gkDarkSPCNum
                 gstrMainViewXLabel = lastmsg
-                gMarkerToView = 8
+                gMarkerToView = gkDarkSPCNum
                 pbSpectraChart.Refresh()
-                gAutoScaleOnArray(FormFromSPCNum(8)) = temporaryAutoScaleValue
+                gAutoScaleOnArray(FormFromSPCNum(gkDarkSPCNum)) = temporaryAutoScaleValue
             End If
         Catch ex As Exception
             Dim strmsg As String
@@ -177,14 +177,14 @@ Module ACQUIRE
 
         ' This saves the Dark spectrum into the reference
         'Check to see if it is after a dark or reference scan
-        If (gnSPCNum <> 9) And (gnSPCNum <> 8) Then
+        If (gnSPCNum <> gkRefSPCNum) And (gnSPCNum <> gkDarkSPCNum) Then
             ' Sample slots keep a copy of the current reference spectrum from slot 9.
             For i = 0 To gSpectra(gnSPCNum).NumPoints
-                gRefArray(gnSPCNum, i) = gDataArray(9, i)
+                gRefArray(gnSPCNum, i) = gDataArray(gkRefSPCNum, i)
             Next i
         End If
 
-        If gnSPCNum <> 8 Then
+        If gnSPCNum <> gkDarkSPCNum Then
             ScanPixelMid = gSpectra(gnSPCNum).NumPoints / 2
             ScanPixelRange = gSpectra(gnSPCNum).NumPoints / 10
             ScanPixelLeft = ScanPixelMid - ScanPixelRange
@@ -287,7 +287,7 @@ Module ACQUIRE
                 If gDarkCorrectionOn Then
                     For SPCPtr = 0 To gSpectra(gnSPCNum).NumPoints
                         ' Dark correction subtracts slot 8 and clamps negatives to 0.
-                        gDataArray(gnSPCNum, SPCPtr) = gDataArray(gnSPCNum, SPCPtr) - gDataArray(8, SPCPtr)
+                        gDataArray(gnSPCNum, SPCPtr) = gDataArray(gnSPCNum, SPCPtr) - gDataArray(gkDarkSPCNum, SPCPtr)
                         If gDataArray(gnSPCNum, SPCPtr) < 0 Then gDataArray(gnSPCNum, SPCPtr) = 0
                     Next SPCPtr
                 End If
@@ -361,7 +361,7 @@ Module ACQUIRE
         gDonotzoom = 0
         gProcessing = 0
 
-        If gNumOverlays > 7 Then gNumOverlays = 7      ' don't overlay more than 8 spectra.
+        If gNumOverlays > gkMaxNumOverlays Then gNumOverlays = gkMaxNumOverlays      ' don't overlay more than 8 spectra.
 
         If gNumOverlays Then
             gnSPCNum = gnSPCNum + 1     ' Increment plot piointer so that it overwrites the 
@@ -371,24 +371,24 @@ Module ACQUIRE
         End If
         ' Assures that number of overlays does not exceed number of
         ' spectra available.
-        If gnSPCNum > 7 Then gnSPCNum = 0
+        If gnSPCNum > gkMaxNumOverlays Then gnSPCNum = 0
 
         ' gStartSPCNum is the oldest slot on screen, wrapped into 0..7. Example: slot 2 with 5
         ' overlays gives -3 + 8 = 5.
         gStartSPCNum = gnSPCNum - gNumOverlays
-        If gStartSPCNum < 0 Then gStartSPCNum = gStartSPCNum + 7 + 1
+        If gStartSPCNum < 0 Then gStartSPCNum = gStartSPCNum + gkMaxNumOverlays + 1
 
         Try
             GetSpectralData(gnSPCNum)
             If gnValidSpectra = -1 Then
                 If gDarkCorrectionOn Then
                     For i = 0 To gSpectra(gnSPCNum).NumPoints
-                        gDataArray(gnSPCNum, i) = gDataArray(gnSPCNum, i) - gDataArray(8, i)
+                        gDataArray(gnSPCNum, i) = gDataArray(gnSPCNum, i) - gDataArray(gkDarkSPCNum, i)
                         If gDataArray(gnSPCNum, i) < 0 Then gDataArray(gnSPCNum, i) = 0
                     Next i
                 End If
 
-                gnOnFormX = 0
+                gnOnFormX = gkOnmdiform1
                 gnMainViewSpectraNumber = gnSPCNum
                 gstrMainViewXLabel = CharDevice
                 gMarkerToView = gnSPCNum
@@ -416,7 +416,7 @@ Module ACQUIRE
         gOLShown = True
         gDonotzoom = 0
         gProcessing = 0
-        If gNumOverlays > 7 Then gNumOverlays = 7      ' don't overlay more than 8 spectra.
+        If gNumOverlays > gkMaxNumOverlays Then gNumOverlays = gkMaxNumOverlays      ' don't overlay more than 8 spectra.
 
         If gNumOverlays Then
             gnSPCNum = gnSPCNum + 1     ' Increment plot pointer so that it overwrites the 
@@ -426,10 +426,10 @@ Module ACQUIRE
         End If
         ' Assures that number of overlays does not exceed number of
         ' spectra available.
-        If gnSPCNum > 7 Then gnSPCNum = 0
+        If gnSPCNum > gkMaxNumOverlays Then gnSPCNum = 0
 
         gStartSPCNum = gnSPCNum - gNumOverlays
-        If gStartSPCNum < 0 Then gStartSPCNum = gStartSPCNum + 7 + 1
+        If gStartSPCNum < 0 Then gStartSPCNum = gStartSPCNum + gkMaxNumOverlays + 1
 
         If ShowCMDDialog() Then
             Try
@@ -444,7 +444,7 @@ Module ACQUIRE
                     MDIForm1.DefInstance.SetRawReflectanceAbsorbanceUI()
                     SelectActiveChart(gnSPCNum)
 
-                    gnOnFormX = 0
+                    gnOnFormX = gkOnmdiform1
 
                     gstrMainViewXLabel = CharDevice
                     pbSpectraChart.Refresh()
@@ -486,54 +486,54 @@ Module ACQUIRE
         gDonotzoom = -1
         gProcessing = 0
         Try
-            GetSpectralData(9)
+            GetSpectralData(gkRefSPCNum)
 
             If gnValidSpectra = -1 Then      ' Replace Ref spectra
                 If gDarkCorrectionOn Then
-                    For i = 0 To gSpectra(9).NumPoints
-                        gDataArray(9, i) = gDataArray(9, i) - gDataArray(8, i)
-                        If gDataArray(9, i) < 0 Then gDataArray(9, i) = 0
+                    For i = 0 To gSpectra(gkRefSPCNum).NumPoints
+                        gDataArray(gkRefSPCNum, i) = gDataArray(gkRefSPCNum, i) - gDataArray(gkDarkSPCNum, i)
+                        If gDataArray(gkRefSPCNum, i) < 0 Then gDataArray(gkRefSPCNum, i) = 0
                     Next i
                 End If
 
                 If gReferenceFileOn Then
 
                     gnValidSpectra = 0
-                    gSpectra(17).FileName = gstrReferenceFileName
+                    gSpectra(gkTempSPCNum).FileName = gstrReferenceFileName
                     ' ReadFile puts the file's reference column into slot 9, so the scan waits in
                     ' gRefArray(9).
-                    For i = 0 To gSpectra(9).NumPoints - 1
-                        gRefArray(9, i) = gDataArray(9, i)
+                    For i = 0 To gSpectra(gkRefSPCNum).NumPoints - 1
+                        gRefArray(gkRefSPCNum, i) = gDataArray(gkRefSPCNum, i)
                     Next i
 
                     ' In this case, the reference spectra is an array file
-                    ReadFile(17)
+                    ReadFile(gkTempSPCNum)
                     gDarkCorrectionOn = NewDarkCorrectionOn ' keep same state even if file says otherwise
 
                     If gnValidSpectra Then
-                        For i = 0 To gSpectra(9).NumPoints - 1
+                        For i = 0 To gSpectra(gkRefSPCNum).NumPoints - 1
                             ' Each pixel becomes measured / file data * file reference. Example:
                             ' 2000 / 1000 * 800 = 1600. A zero in the file's data gives 0.
-                            If gDataArray(17, i) <> 0 Then
-                                gDataArray(9, i) = gRefArray(9, i) / gDataArray(17, i)
+                            If gDataArray(gkTempSPCNum, i) <> 0 Then
+                                gDataArray(gkRefSPCNum, i) = gRefArray(gkRefSPCNum, i) / gDataArray(gkTempSPCNum, i)
                             Else
-                                gDataArray(9, i) = 0
+                                gDataArray(gkRefSPCNum, i) = 0
                             End If
-                            gDataArray(9, i) = gDataArray(9, i) * gRefArray(17, i)
-                            gRefArray(gnSPCNum, i) = gDataArray(9, i)
+                            gDataArray(gkRefSPCNum, i) = gDataArray(gkRefSPCNum, i) * gRefArray(gkTempSPCNum, i)
+                            gRefArray(gnSPCNum, i) = gDataArray(gkRefSPCNum, i)
 
                         Next i
                     End If
                 End If
 
                 ' Turn off autoscaling on refernce spectra
-                temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(9))
-                gAutoScaleOnArray(FormFromSPCNum(9)) = -1
-                gnMainViewSpectraNumber = 9
+                temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(gkRefSPCNum))
+                gAutoScaleOnArray(FormFromSPCNum(gkRefSPCNum)) = -1
+                gnMainViewSpectraNumber = gkRefSPCNum
                 gstrMainViewXLabel = CharDevice
-                gMarkerToView = 9
+                gMarkerToView = gkRefSPCNum
                 pbSpectraChart.Refresh()
-                gAutoScaleOnArray(FormFromSPCNum(9)) = temporaryAutoScaleValue
+                gAutoScaleOnArray(FormFromSPCNum(gkRefSPCNum)) = temporaryAutoScaleValue
             End If
 
         Catch ex As Exception
@@ -610,7 +610,7 @@ Module ACQUIRE
 
             Case "I"
             ' Escape redraws the chart and stops autoscan.
-            Case Chr(27)
+            Case Chr(KEY_ESCAPE)
                 pbSpectraChart.Refresh()
                 If MDIForm1.DefInstance.Timer1.Enabled Then    'See if in measuring state
                     AutoScanOff()
@@ -759,7 +759,7 @@ Module ACQUIRE
             MsbsIntensity = CType(gIntensity \ NumPts, Int16)
             LsbsIntensity = gIntensity - (MsbsIntensity * NumPts)
 
-            bytbffone(0) = &H1
+            bytbffone(0) = EUniSpecCommands.eSetScanParams
 
             SerialPort.Output = bytbffone
             SerialPort.InputLen = 0
@@ -1165,7 +1165,7 @@ Module ACQUIRE
                 gSerialStatus = ESerialRspStatus.ePending
                 ' A single byte 2 requests the scan. Replies are gathered by SerialPort_ScanByteRx
                 ' for up to 10 s.
-                scanRequest(0) = &H2
+                scanRequest(0) = EUniSpecCommands.eRequestScan
                 SerialPort.Output = scanRequest
                 gScanBytesReceived = 0
                 gNexBin = 0
@@ -1608,9 +1608,7 @@ Module ACQUIRE
         If gScanAttempted Then
             SendScanParameters()
         Else
-            Dim intposn As Int16
-            intposn = 17
-            MMSPCAcqire(intposn)
+            MMSPCAcqire(gkTempSPCNum)
             SendScanParameters()
         End If
         gShowSpectra = False
@@ -1657,7 +1655,7 @@ Module ACQUIRE
 
                 ReDim bytbufferone(0)
                 DebugLogWriteLine("SendScanParams: sending cmd.", ETrace.eVerbose)
-                bytbufferone(0) = 1
+                bytbufferone(0) = EUniSpecCommands.eSetScanParams
                 ' Leftover replies are cleared first so CAL_WaitForAny waits for the answer to
                 ' this command.
                 CAL_Clear() ' get rid of any left over responses
@@ -1722,16 +1720,13 @@ Module ACQUIRE
                 SendScanParameters()
             End If
 
-            Dim intposni As Int16
-            intposni = 17
-            MMSPCAcqire(intposni)
-            intposni = 17
-            Autoscale(intposni)
+            MMSPCAcqire(gkTempSPCNum)
+            Autoscale(gkTempSPCNum)
 
             If gBeepOn Then gSoundPlayer.Play()
             ' Example: a range of 600 gives 45000 / 600 = 75, so the time becomes 40 * 75 = 3000.
             ' A range of 9000 gives 5, so 200.
-            MaxADVal = CType(45000 / (gSpectra(17).MaxY - gSpectra(17).MinY), Single)
+            MaxADVal = CType(45000 / (gSpectra(gkTempSPCNum).MaxY - gSpectra(gkTempSPCNum).MinY), Single)
 
             ' Fool program into displaying all the data when auto setting integration.
             gIntegTime = CType((40 * MaxADVal), Int32)

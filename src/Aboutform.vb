@@ -62,11 +62,11 @@ Partial Friend Class Aboutform
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim KeyAscii As Integer = Asc(e.KeyChar)
-        If KeyAscii = 27 Then 'Esc
+        If KeyAscii = KEY_ESCAPE Then 'Esc
             Me.Close()
         End If
         'Return
-        If KeyAscii = 13 Then 'Enter
+        If KeyAscii = KEY_ENTER Then 'Enter
             Me.Close()
         End If
 

@@ -160,9 +160,9 @@ Cleanup:
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim KeyAscii As Integer
         KeyAscii = Asc(e.KeyChar)
-        If KeyAscii = 27 Then
+        If KeyAscii = KEY_ESCAPE Then
             Me.DialogResult = DialogResult.Cancel
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = KEY_ENTER Then
             Me.DialogResult = DialogResult.OK
         End If
 
@@ -172,9 +172,9 @@ Cleanup:
         ' Read something from the Keyboard
         Dim KeyAscii As Integer = Asc(e.KeyChar)
         ' The cancel button should have a keycode value of "27".
-        If KeyAscii = 27 Then
+        If KeyAscii = KEY_ESCAPE Then
             Me.DialogResult = DialogResult.Cancel
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = KEY_ENTER Then
             Me.DialogResult = DialogResult.OK
         End If
     End Sub
@@ -182,9 +182,9 @@ Cleanup:
         ' Read something from the Keyboard
         Dim KeyAscii As Integer = Asc(e.KeyChar)
         ' The cancel button should have a keycode value of "27".
-        If KeyAscii = 27 Then
+        If KeyAscii = KEY_ESCAPE Then
             Me.DialogResult = DialogResult.Cancel
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = KEY_ENTER Then
             Me.DialogResult = DialogResult.OK
         End If
     End Sub

@@ -21,7 +21,7 @@ Module CHART
         Try
             ' The zoom range applies only to overlay slots 0 to 7. Higher slots always use their
             ' own MinX and MaxX.
-            If (gZoomOn And (aSPCNum < 8)) <> 0 Then
+            If (gZoomOn And (aSPCNum < gkDarkSPCNum)) <> 0 Then
                 lHighWavelength = gHighWavelength
                 lLowWavelength = gLowWavelength
             Else
@@ -97,7 +97,7 @@ Module CHART
             Dim lMax As Single
             ' Ratio modes apply only to slots 0 to 7 that have reflectance enabled. Other slots
             ' scale on raw data. CalcDraw uses the same test, so scaling and plotting agree.
-            If (gViewReflectanceOn And (Not aSPCNum > 7) And (Not gSpectra(aSPCNum).ReflectanceOff)) <> 0 Then
+            If (gViewReflectanceOn And (Not aSPCNum > gkMaxNumOverlays) And (Not gSpectra(aSPCNum).ReflectanceOff)) <> 0 Then
                 Dim lCurVal As Single
                 If (Not gViewAbsorbanceOn) Then
                     ' A zero reference counts as a ratio of 1 instead of dividing by zero.
@@ -232,7 +232,7 @@ Module CHART
             lToPos = gSpectra(aSPCNum).LowerGridPos + gSpectra(aSPCNum).GridMinY * gSpectra(aSPCNum).YScaleFactor
             ' This test must stay in step with Autoscale's mode test, or values get plotted with a
             ' scale computed for another quantity.
-            If (gViewReflectanceOn = True) And (aSPCNum <= 7) And (Not gSpectra(aSPCNum).ReflectanceOff) Then
+            If (gViewReflectanceOn = True) And (aSPCNum <= gkMaxNumOverlays) And (Not gSpectra(aSPCNum).ReflectanceOff) Then
                 ' gValY is indexed by sample, so it must hold at least NumPoints entries.
                 For gele As Short = 0 To (gSpectra(aSPCNum).NumPoints - 1)
                     'do reflectance or transmittance?
@@ -311,7 +311,7 @@ Module CHART
 
                 Dim lHighWavelength As Single
                 Dim lLowWavelength As Single
-                If (gZoomOn And (aSPCNum < 8)) <> 0 Then
+                If (gZoomOn And (aSPCNum < gkDarkSPCNum)) <> 0 Then
                     lHighWavelength = gHighWavelength
                     lLowWavelength = gLowWavelength
                 Else
@@ -436,17 +436,17 @@ Module CHART
             End If
             ' Slot 12 places the grid for both 11 and 12. Other slots above 7 place only their own
             ' grid. Slots 0 to 9 share one grid so that overlays line up.
-            If aSPCNum = 12 Then
+            If aSPCNum = gkExperimentalSPCNum Then
                 'exp
-                gSpectra(11).LeftGridPos = iGridHWidth
-                gSpectra(11).RightGridPos = iGridJPos
-                gSpectra(11).UpperGridPos = iGridGPos
-                gSpectra(11).LowerGridPos = iGridFPos
-                gSpectra(12).LeftGridPos = iGridHWidth
-                gSpectra(12).RightGridPos = iGridJPos
-                gSpectra(12).UpperGridPos = iGridGPos
-                gSpectra(12).LowerGridPos = iGridFPos
-            ElseIf aSPCNum > 7 Then
+                gSpectra(gkNormDiffSPCNum).LeftGridPos = iGridHWidth
+                gSpectra(gkNormDiffSPCNum).RightGridPos = iGridJPos
+                gSpectra(gkNormDiffSPCNum).UpperGridPos = iGridGPos
+                gSpectra(gkNormDiffSPCNum).LowerGridPos = iGridFPos
+                gSpectra(gkExperimentalSPCNum).LeftGridPos = iGridHWidth
+                gSpectra(gkExperimentalSPCNum).RightGridPos = iGridJPos
+                gSpectra(gkExperimentalSPCNum).UpperGridPos = iGridGPos
+                gSpectra(gkExperimentalSPCNum).LowerGridPos = iGridFPos
+            ElseIf aSPCNum > gkMaxNumOverlays Then
                 'derivative
                 gSpectra(aSPCNum).LeftGridPos = iGridHWidth
                 gSpectra(aSPCNum).RightGridPos = iGridJPos
@@ -454,7 +454,7 @@ Module CHART
                 gSpectra(aSPCNum).LowerGridPos = iGridFPos
             Else
                 'raw,reference, integral, average, diagnostics. must be an integer or they dont get displayed
-                For lActiveSPCNum As Short = 0 To 9
+                For lActiveSPCNum As Short = 0 To gkRefSPCNum
                     gSpectra(lActiveSPCNum).LeftGridPos = iGridHWidth
                     gSpectra(lActiveSPCNum).RightGridPos = iGridJPos
                     gSpectra(lActiveSPCNum).UpperGridPos = iGridGPos
@@ -502,7 +502,7 @@ Module CHART
                 Case eSPC.DiagnosticsIndex
                     aGC.DrawString("Diagnostics Index", myFont, myBrush, XPos, YPos)
             End Select
-            If (aSPCNum < 8) Then 'not a derivative
+            If (aSPCNum < gkDarkSPCNum) Then 'not a derivative
 
                 Dim lProcessingType As String
                 If Not gProcessing Then
@@ -633,7 +633,7 @@ Module CHART
         Try
             Dim lLowWavelength As Single
             Dim lHighWavelength As Single
-            If (gZoomOn And (aSPCNum < 8)) <> 0 Then
+            If (gZoomOn And (aSPCNum < gkDarkSPCNum)) <> 0 Then
                 lHighWavelength = gHighWavelength
                 lLowWavelength = gLowWavelength
             Else
@@ -764,7 +764,7 @@ Module CHART
                 If myLastDrawnTick > gSpectra(aSPCNum).RightGridPos Then
                     Exit For
                 End If
-                If (MDIForm1.DefInstance.miViewTS.Checked = True And (gStampTime = -1)) Or aSPCNum < 10 Then
+                If (MDIForm1.DefInstance.miViewTS.Checked = True And (gStampTime = -1)) Or aSPCNum < gkRatioSPCNum Then
                     '   draw the tick and label
                     aGC.DrawLine(myPen, _
                         myLastDrawnTick, _
@@ -854,7 +854,7 @@ Module CHART
             SixtyPctPos = CShort(gSpectra(aSPCNum).UpperGridPos + gGridHeight * 0.39999998!)
             FourtyPctPos = CShort(gSpectra(aSPCNum).UpperGridPos + gGridHeight * 0.6!)
             TwentyPctPos = CShort(gSpectra(aSPCNum).UpperGridPos + gGridHeight * 0.8!)
-            If aSPCNum < 8 Then
+            If aSPCNum < gkDarkSPCNum Then
                 ' ChartXPos and ChartYPos are module-level and act as the text cursor for
                 ' WriteNumber. They are moved here for each label, and DrawGrid recalculates them
                 ' on its next call.
@@ -989,7 +989,7 @@ Module CHART
         Dim lCount As Short, lMinY As Single, lMaxY As Single, lYScaleFactor As Single
         Dim iStartSPCNum As Short
         ' Only overlay slots 0 to 7 record the overlay start.
-        If aSPCNum < 8 Then
+        If aSPCNum < gkDarkSPCNum Then
             gMdiform1StartSPCNum = gStartSPCNum
         End If
         ' -1 means no marker slot was chosen, so this slot is used. It is reset at the end so each
@@ -1003,7 +1003,7 @@ Module CHART
         End If
         ' Index slots above 7 draw alone, except the experimental index, which overlays from
         ' gStartSPCNum like the raw slots.
-        If (aSPCNum > 7) And Not (aSPCNum = eSPC.ExperimentalIndex) Then
+        If (aSPCNum > gkMaxNumOverlays) And Not (aSPCNum = eSPC.ExperimentalIndex) Then
             'Indexes can be drawn two ways; individually with changed infor on the index or as an overlaoy and autoscaled to total size.
             iStartSPCNum = aSPCNum
         Else 'Reference, dark current, raw
@@ -1021,12 +1021,12 @@ Module CHART
             ' A start slot above the current slot means the overlays have wrapped around the eight
             ' slots. All of slots 0 to 7 are therefore rescaled to one common range.
             DebugLogWriteLine("ShowSpectra: scan overlays wrapped", ETrace.eVerbose)
-            For lCount = 0 To 7
+            For lCount = 0 To gkMaxNumOverlays
                 Autoscale(lCount)
             Next
             lMinY = CSng(gSpectra(iStartSPCNum).GridMinY)
             lMaxY = CSng(gSpectra(iStartSPCNum).GridMaxY)
-            For lCount = 0 To 7
+            For lCount = 0 To gkMaxNumOverlays
                 If gSpectra(lCount).GridMinY < lMinY Then
                     lMinY = CSng(gSpectra(lCount).GridMinY)
                 End If
@@ -1038,7 +1038,7 @@ Module CHART
             ' pixels per unit.
             lYScaleFactor = CSng(gGridHeight / (lMaxY - lMinY))
 
-            For lCount = 0 To 7
+            For lCount = 0 To gkMaxNumOverlays
                 gSpectra(lCount).GridMinY = lMinY
                 gSpectra(lCount).GridMaxY = lMaxY
                 gSpectra(lCount).YScaleFactor = lYScaleFactor

@@ -43,7 +43,7 @@ Friend Class ERASEFORM
 		' ASCII codes: 27 Escape, 110/78 n/N, 121/89 y/Y.
 		Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
 
-		If KeyAscii = 27 Then
+		If KeyAscii = KEY_ESCAPE Then
 			DefInstance.Close()
 		End If
 

@@ -183,9 +183,9 @@ Module FILEUTIL
                 'This column always contains reference scan of 'other' instrument
                 'and we make a kludge: storing the reference together with
                 'the data array in order to be able to compare the two.
-                gDataArray(9, li) = data
+                gDataArray(gkRefSPCNum, li) = data
                 'Here for Reflectance mode
-                gRefArray(SPCNum, li) = gDataArray(9, li)
+                gRefArray(SPCNum, li) = gDataArray(gkRefSPCNum, li)
                 ' A row with wavelength 0 ends the data and is not counted in NumPoints.
                 If gWaveArray(SPCNum, li) = 0 Then
                     Exit While
@@ -457,13 +457,11 @@ Module FILEUTIL
                                     ReDim gBandStartArray(gIndexVal.NumBands)
                                     ReDim gBandEndArray(gIndexVal.NumBands)
                                 Case "Ratio Use Average"
-                                    ' The index is written as n - 1 to match WriteIni: Ratio is 1,
-                                    ' NormDiff 2, Experimental 3.
-                                    gUseAverage(1 - 1) = CType(Val(ItemValue), Int16)
+                                    gUseAverage(gkRatioIndex) = CType(Val(ItemValue), Int16)
                                 Case "NormDiff Use Average"
-                                    gUseAverage(2 - 1) = CType(Val(ItemValue), Int16)
+                                    gUseAverage(gkNormDiffIndex) = CType(Val(ItemValue), Int16)
                                 Case "Experimental Use Average"
-                                    gUseAverage(3 - 1) = CType(Val(ItemValue), Int16)
+                                    gUseAverage(gkExperimentalIndex) = CType(Val(ItemValue), Int16)
                                 Case "Ratio Numerator"
                                     gIndexVal.RatioNumerator = CType(Val(ItemValue), Int16)
                                 ' Key spellings must match WriteIni exactly. A key changed in only
@@ -655,7 +653,7 @@ Module FILEUTIL
             gColorOf.Text = gkBLACK
         End If
         If gColorOf.CHART_Lines = 0 Then
-            gColorOf.CHART_Lines = &H7F7F7F
+            gColorOf.CHART_Lines = gkGREY
         End If
         If gColorOf.Curve = 0 Then
             gColorOf.Curve = gkBLUE
@@ -827,7 +825,7 @@ Module FILEUTIL
         Static strSavedFileName As String
 
         ' Only slots 0 to 9 can be saved here.
-        If aSPCNum > 9 Then
+        If aSPCNum > gkRefSPCNum Then
             MsgBox("Please use 'Indices - Save' menu to save index data.", MsgBoxStyle.Information, "UniSpec")
             Exit Sub
         End If
@@ -908,7 +906,7 @@ Module FILEUTIL
                 Call WriteHeader(aSPCNum, sw, comment)
                 ' Slots 0 to 7 are written with their reference column. Slots 8 and 9 always get
                 ' "0. " in that column.
-                If aSPCNum < 8 Then
+                If aSPCNum < gkDarkSPCNum Then
                     For I = 0 To gSpectra(aSPCNum).NumPoints - 1
                         sw.Write(Format(gWaveArray(aSPCNum, I), "####.0 "))
                         sw.Write(Chr(9))
@@ -1160,9 +1158,9 @@ Module FILEUTIL
                 sw.WriteLine("Band Start " & CleanInt(I + 1) & "=" & CleanSingle(gBandStartArray(I)))
                 sw.WriteLine("Band End " & CleanInt(I + 1) & "=" & CleanSingle(gBandEndArray(I)))
             Next I
-            sw.WriteLine("Ratio Use Average=" & CleanInt(gUseAverage(1 - 1)))
-            sw.WriteLine("NormDiff Use Average=" & CleanInt(gUseAverage(2 - 1)))
-            sw.WriteLine("Experimental Use Average=" & CleanInt(gUseAverage(3 - 1)))
+            sw.WriteLine("Ratio Use Average=" & CleanInt(gUseAverage(gkRatioIndex)))
+            sw.WriteLine("NormDiff Use Average=" & CleanInt(gUseAverage(gkNormDiffIndex)))
+            sw.WriteLine("Experimental Use Average=" & CleanInt(gUseAverage(gkExperimentalIndex)))
             sw.WriteLine("Ratio Numerator=" & CleanInt(gIndexVal.RatioNumerator))
             sw.WriteLine("Ratio Denomintor=" & CleanInt(gIndexVal.RatioDenominator))
             sw.WriteLine("Norm. Diff. X=" & CleanInt(gIndexVal.NormDiffX))

@@ -33,13 +33,13 @@ Module GraphUtils
                     ' band integration below reads reflectance. A zero reference point gives 1
                     ' instead of dividing by zero.
                     If gRefArray(gnSPCNum, SPCNum) <> 0 Then
-                        gDataArray(17, SPCNum) = gDataArray(gnSPCNum, SPCNum) / gRefArray(gnSPCNum, SPCNum)
+                        gDataArray(gkTempSPCNum, SPCNum) = gDataArray(gnSPCNum, SPCNum) / gRefArray(gnSPCNum, SPCNum)
                     Else
-                        gDataArray(17, SPCNum) = 1
+                        gDataArray(gkTempSPCNum, SPCNum) = 1
                     End If
-                    gWaveArray(17, SPCNum) = gWaveArray(gnSPCNum, SPCNum)
+                    gWaveArray(gkTempSPCNum, SPCNum) = gWaveArray(gnSPCNum, SPCNum)
                 Next
-                SPCToView = 17
+                SPCToView = gkTempSPCNum
 
             Else
                 SPCToView = gnSPCNum
@@ -73,7 +73,7 @@ Module GraphUtils
 
                 ' When averaging is selected, the index uses the values left in RefNumerator and
                 ' RefDenominator instead of the Integrate return values.
-                If gUseAverage(0) Then
+                If gUseAverage(gkRatioIndex) Then
                     tResult8 = RefNumerator
                     tResult7 = RefDenominator
                 Else
@@ -87,8 +87,8 @@ Module GraphUtils
                     gIndexVal.Ratio = tResult8 / tResult7
                 End If
 
-                gStartSPCNum = 10
-                ShowIndexChart(gIndexVal.Ratio, 10, gRatioElementNum, gElapsedTime)
+                gStartSPCNum = gkRatioSPCNum
+                ShowIndexChart(gIndexVal.Ratio, gkRatioSPCNum, gRatioElementNum, gElapsedTime)
                 gRatioElementNum += 1
 
             End If 'if show ratio calculations
@@ -101,7 +101,7 @@ Module GraphUtils
                 tResult3 = Integrate(gIndexVal.NormDiffX - 1, X, SPCToView)
                 tResult4 = Integrate(gIndexVal.NormDiffY - 1, Y, SPCToView)
 
-                If gUseAverage(1) Then
+                If gUseAverage(gkNormDiffIndex) Then
                     tResult9 = X
                     tResult10 = Y
                 Else
@@ -127,7 +127,7 @@ Module GraphUtils
                 tResult11 = Integrate(gIndexVal.Band3 - 1, NDF, SPCToView)
                 tResult12 = Integrate(gIndexVal.Band4 - 1, Z, SPCToView)
 
-                If gUseAverage(2) Then
+                If gUseAverage(gkExperimentalIndex) Then
                     tResult1 = ExperimentalAverage
                     tResult2 = DiagnosticAverage
                     tResult3 = NDF
@@ -185,14 +185,14 @@ Case_out:
             ' are appended whenever the menu item is checked, even when zero band settings skipped
             ' the calculation.
             If MDIForm1.DefInstance.miCalcNDI.Checked Then
-                gStartSPCNum = 11
-                ShowIndexChart(gIndexVal.NormDiff, 11, gNormDiffElementNum, gElapsedTime)
+                gStartSPCNum = gkNormDiffSPCNum
+                ShowIndexChart(gIndexVal.NormDiff, gkNormDiffSPCNum, gNormDiffElementNum, gElapsedTime)
                 gNormDiffElementNum += 1
             End If
 
             If MDIForm1.DefInstance.miCalcExper.Checked Then
-                gStartSPCNum = 12
-                ShowIndexChart(gIndexVal.Experimental, 12, gExperimentalElementnum, gElapsedTime)
+                gStartSPCNum = gkExperimentalSPCNum
+                ShowIndexChart(gIndexVal.Experimental, gkExperimentalSPCNum, gExperimentalElementnum, gElapsedTime)
                 gExperimentalElementnum += 1
             End If
 
@@ -200,8 +200,8 @@ Case_out:
             If MDIForm1.DefInstance.miCalcDeriv.Checked And (gIndexVal.Derivative <> 0) Then
                 FunctionName = "Derivative Index"
                 gIndexVal.DerivResult = CalcDerivBand(SPCToView)
-                gStartSPCNum = 13
-                ShowIndexChart(gIndexVal.DerivResult, 13, gDerivativeElementNum, gElapsedTime)
+                gStartSPCNum = gkDerivativeSPCNum
+                ShowIndexChart(gIndexVal.DerivResult, gkDerivativeSPCNum, gDerivativeElementNum, gElapsedTime)
 
                 gDerivativeElementNum += 1
             End If
@@ -210,8 +210,8 @@ Case_out:
             If MDIForm1.DefInstance.miCalcIntegral.Checked And (gIndexVal.Integral <> 0) Then
                 FunctionName = "Integral Index"
                 gIndexVal.IntegralResult = Integrate(gIndexVal.Integral - 1, tResult14, SPCToView)
-                gStartSPCNum = 14
-                ShowIndexChart(gIndexVal.IntegralResult, 14, gIntegralElementNum, gElapsedTime)
+                gStartSPCNum = gkIntegralSPCNum
+                ShowIndexChart(gIndexVal.IntegralResult, gkIntegralSPCNum, gIntegralElementNum, gElapsedTime)
                 gIntegralElementNum += 1
 
             End If
@@ -220,8 +220,8 @@ Case_out:
             If MDIForm1.DefInstance.miCalcAverage.Checked And (gIndexVal.Average <> 0) Then
                 FunctionName = "Average Index"
                 tResult14 = Integrate(gIndexVal.Average - 1, gIndexVal.AverageResult, SPCToView)
-                gStartSPCNum = 15
-                ShowIndexChart(gIndexVal.AverageResult, 15, gAverageElementNum, gElapsedTime)
+                gStartSPCNum = gkAverageSPCNum
+                ShowIndexChart(gIndexVal.AverageResult, gkAverageSPCNum, gAverageElementNum, gElapsedTime)
                 gAverageElementNum += 1
 
             End If
@@ -230,8 +230,8 @@ Case_out:
             If MDIForm1.DefInstance.miCalcDiag.Checked Then
                 FunctionName = "Diagnostic Index"
                 gIndexVal.Diagnostics = gVoltage
-                gStartSPCNum = 16
-                ShowIndexChart(gVoltage, 16, gDiagnosticsElementNum, gElapsedTime)
+                gStartSPCNum = gkDiagnosticsSPCNum
+                ShowIndexChart(gVoltage, gkDiagnosticsSPCNum, gDiagnosticsElementNum, gElapsedTime)
                 gDiagnosticsElementNum += 1
 
             End If
@@ -262,7 +262,7 @@ Case_out:
 
         ' The reflectance path applies only to spectra 0 to 7, when reflectance view is on and the
         ' spectrum does not turn it off.
-        If Not (CType(gViewReflectanceOn = -1 And (SPCNum <= 7), Short) And Not gSpectra(SPCNum).ReflectanceOff) = 0 Then
+        If Not (CType(gViewReflectanceOn = -1 And (SPCNum <= gkMaxNumOverlays), Short) And Not gSpectra(SPCNum).ReflectanceOff) = 0 Then
 
             If gRefArray(SPCNum, j) <> 0 Then
                 TransSngl = gDataArray(SPCNum, j) / gRefArray(SPCNum, j)
@@ -306,7 +306,7 @@ Case_out:
         Dim bSPCNum As Short
 
         ' This clears the marker state on chart slots 0 to 16.
-        For bSPCNum = 0 To 16
+        For bSPCNum = 0 To gkDiagnosticsSPCNum
             If gSpectra(bSPCNum).MarkerActive Then
                 gSpectra(bSPCNum).DatPoint = 0
                 gSpectra(bSPCNum).OldDatPoint = 0
@@ -367,7 +367,7 @@ Try
 
         ' Zoom limits apply only to spectra below 8. Index charts always use their own MinX and
         ' MaxX.
-        If CType(gZoomOn And Not aSPC >= 8, Short) Then
+        If CType(gZoomOn And Not aSPC >= gkDarkSPCNum, Short) Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else
@@ -419,7 +419,7 @@ Try
         Dim strUnits As String
         Dim TextWidth As Integer
 
-        If aSPC < 8 Then
+        If aSPC < gkDarkSPCNum Then
             TextWidth = aG.MeasureString("000.0 nm, 0.000, pixel=100", msFont).Width
         Else
             TextWidth = aG.MeasureString("000.0 Seconds, 0.000", msFont).Width
@@ -433,7 +433,7 @@ Try
         aX = aX + aG.MeasureString(currStr, msFont).Width
 
         ' Charts 10 and above are time-based, so their x value is shown in seconds.
-        If aSPC < 10 Then
+        If aSPC < gkRatioSPCNum Then
             currStr = "nm, "
         Else
             currStr = "Seconds, "
@@ -443,9 +443,9 @@ Try
 
         Dim temp As Single
         ' Here the reflectance divisor is spectrum 9, not gRefArray.
-        If (CType(gViewReflectanceOn = -1 And aSPC <= 7, Short) And Not gSpectra(aSPC).ReflectanceOff) <> 0 Then
-            If gDataArray(9, gSpectra(aSPC).DatPoint) <> 0 Then
-                temp = gDataArray(aSPC, gSpectra(aSPC).DatPoint) / gDataArray(9, gSpectra(aSPC).DatPoint)
+        If (CType(gViewReflectanceOn = -1 And aSPC <= gkMaxNumOverlays, Short) And Not gSpectra(aSPC).ReflectanceOff) <> 0 Then
+            If gDataArray(gkRefSPCNum, gSpectra(aSPC).DatPoint) <> 0 Then
+                temp = gDataArray(aSPC, gSpectra(aSPC).DatPoint) / gDataArray(gkRefSPCNum, gSpectra(aSPC).DatPoint)
             Else
                 temp = 1
             End If
@@ -467,7 +467,7 @@ Try
         aG.DrawString(currStr, msFont, mybrush, aX, aY)
         aX = aX + aG.MeasureString(currStr, msFont).Width
 
-        If aSPC < 10 Then
+        If aSPC < gkRatioSPCNum Then
             ' The pixel number is shown 1-based.
             currStr = ", Pixel=" + CleanInt(gSpectra(aSPC).DatPoint + 1)
             aG.DrawString(currStr, msFont, mybrush, aX, aY)
@@ -499,7 +499,7 @@ End Try
         Dim newx As Single
         Dim newy As Single
 
-        If CType(gZoomOn And Not aSPC >= 8, Short) Then
+        If CType(gZoomOn And Not aSPC >= gkDarkSPCNum, Short) Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else
@@ -578,7 +578,7 @@ End Try
         Dim newx As Single
         Dim newy As Single
 
-        If CType(gZoomOn And Not aSPC >= 8, Short) Then
+        If CType(gZoomOn And Not aSPC >= gkDarkSPCNum, Short) Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else
@@ -647,7 +647,7 @@ End Try
 
         'only move the marker if a parameter is set
         '(actually x is set to -1 from Readarraws...)
-        If (Inkey >= 33 And Inkey <= 40 Or Inkey = -1 Or X = -1) Then
+        If (Inkey >= KEY_PAGEUP And Inkey <= KEY_DOWN Or Inkey = gkMouseCalled Or X = gkEraseMarker) Then
         Else
             'exit the routine if the value XPos is not -1 and Inkey is not
             'zero 1...
@@ -665,7 +665,7 @@ End Try
         'here we go...
         Dim newx As Single
         Dim newy As Single
-        If CType(gZoomOn And Not SPCNum >= 8, Short) Then
+        If CType(gZoomOn And Not SPCNum >= gkDarkSPCNum, Short) Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else
@@ -705,7 +705,7 @@ End Try
         If Not gSpectra(SPCNum).MarkerActive Then
             'firstpaint
 
-            If X = -2 Then X = 0
+            If X = gkRedrawMarker Then X = 0
             gSpectra(SPCNum).MarkerActive = True
             gSpectra(SPCNum).DatPoint = startScan
             Border = gridleft
@@ -718,7 +718,7 @@ End Try
         If gSpectra(SPCNum).OldDatPoint = 0 Then Border = gridleft
 
         ' X = -1 draws no marker or readout; the pen, brush and font are released at PointsFewer.
-        If X = -1 Then
+        If X = gkEraseMarker Then
 
 
             CrossHair(FormX, Border, NewPos)
@@ -741,9 +741,9 @@ End Try
             Select Case Inkey
                 ' Codes 37 and 39 are the Left and Right arrows. Up (38) and Down (40) pass the
                 ' entry test but reach Case Else and exit.
-                Case 37
+                Case KEY_LEFT
                     gSpectra(SPCNum).DatPoint = gSpectra(SPCNum).DatPoint - 1
-                Case 39
+                Case KEY_RIGHT
                     gSpectra(SPCNum).DatPoint = gSpectra(SPCNum).DatPoint + 1
                 Case Windows.Forms.Keys.PageUp
                     gSpectra(SPCNum).DatPoint = gSpectra(SPCNum).DatPoint - 20
@@ -753,7 +753,7 @@ End Try
                     gSpectra(SPCNum).DatPoint = startScan
                 Case Windows.Forms.Keys.End
                     gSpectra(SPCNum).DatPoint = startScan + numPoints / 2
-                Case -1
+                Case gkMouseCalled
                     If X >= gSpectra(SPCNum).LeftGridPos And _
                         X <= gSpectra(SPCNum).RightGridPos Then
 
@@ -784,7 +784,7 @@ End Try
             'in pixels
             NewYPos = CalcYPixPos(gSpectra(SPCNum).DatPoint, SPCNum)
             ' X = -2 draws the marker on a chart that has just become active.
-            If X = -2 Then
+            If X = gkRedrawMarker Then
                 gGrfx.DrawLine(Marker, _
                                 NewXPos, gSpectra(SPCNum).UpperGridPos, NewXPos, gSpectra(SPCNum).LowerGridPos)
 
@@ -793,7 +793,7 @@ End Try
 
 
                 CrossHair(FormX, NewXPos, NewYPos)
-                If SPCNum < 8 Then
+                If SPCNum < gkDarkSPCNum Then
                     X = gGrfx.MeasureString("000.0 nm, 0.000, pixel=100", msFont).Width
                 Else
                     X = gGrfx.MeasureString("000.0 Seconds, 0.000", msFont).Width
@@ -817,7 +817,7 @@ End Try
             'get my lenghth and Height of the string for the drawstring function
 
 
-            If SPCNum < 8 Then
+            If SPCNum < gkDarkSPCNum Then
                 X = gGrfx.MeasureString("000.0 nm, 0.000, pixel=100", msFont).Width
             Else
                 X = gGrfx.MeasureString("000.0 Seconds, 0.000", msFont).Width
@@ -845,7 +845,7 @@ End Try
             'redeclare Printx since it changes
             PrintX = CType(PrintX + gGrfx.MeasureString(currStr, msFont).Width, Short)
 
-            If SPCNum < 10 Then
+            If SPCNum < gkRatioSPCNum Then
                 currStr = "nm, "
             Else
                 currStr = "Seconds, "
@@ -858,9 +858,9 @@ End Try
             Dim num As Single
             ' As in ShowMarker, reflectance here divides by spectrum 9, and absorbance is log10(1
             ' / R).
-            If CType(gViewReflectanceOn = -1 And SPCNum <= 7, Short) And Not gSpectra(SPCNum).ReflectanceOff Then
-                If gDataArray(9, gSpectra(SPCNum).DatPoint) <> 0 Then
-                    num = gDataArray(SPCNum, gSpectra(SPCNum).DatPoint) / gDataArray(9, gSpectra(SPCNum).DatPoint)
+            If CType(gViewReflectanceOn = -1 And SPCNum <= gkMaxNumOverlays, Short) And Not gSpectra(SPCNum).ReflectanceOff Then
+                If gDataArray(gkRefSPCNum, gSpectra(SPCNum).DatPoint) <> 0 Then
+                    num = gDataArray(SPCNum, gSpectra(SPCNum).DatPoint) / gDataArray(gkRefSPCNum, gSpectra(SPCNum).DatPoint)
                 Else
                     num = 1
                 End If
@@ -882,7 +882,7 @@ End Try
             'redeclare Printx since it changes
             PrintX = CType(PrintX + gGrfx.MeasureString(currStr, msFont).Width, Int16)
 
-            If SPCNum < 10 Then
+            If SPCNum < gkRatioSPCNum Then
                 currStr = ", Pixel=" + CleanInt(gSpectra(SPCNum).DatPoint + 1)
                 gGrfx.DrawString(currStr, msFont, mybrush, PrintX, PrintY)
                 'redeclare Printx since it changes
@@ -923,10 +923,10 @@ PointsFewer:
 
         NewNum = SPCNum
         Dim OldNum As Short
-        OldNum = gFormSPCArray(0)
+        OldNum = gFormSPCArray(gkOnmdiform1)
         ' gFormSPCArray(0) tracks the chart shown on the main form. The marker is moved only when
         ' the chart actually changes.
-        gFormSPCArray(0) = NewNum
+        gFormSPCArray(gkOnmdiform1) = NewNum
 
         If NewNum <> OldNum Then
             SwapActiveChart(MDIForm1.DefInstance, NewNum, OldNum)
@@ -957,7 +957,7 @@ PointsFewer:
     Public Sub CalcNewSPCNum(ByRef NewSPCNum As Object, ByRef OldSPCNum As Object)
 
         Select Case gnOnFormX
-            Case 0
+            Case gkOnmdiform1
                 If gStartSPCNum < gnSPCNum Then
                     Dim maximumSPCnum As Short = gStartSPCNum
                     Dim minimumSPCnum As Short = gnSPCNum
@@ -980,20 +980,20 @@ PointsFewer:
 
                     gFormSPCArray(gnOnFormX) = NewSPCNum
                 End If
-            Case 2
+            Case gkOnNormDiffForm
                  If MDIForm1.DefInstance.miCalcNDI.Checked And _
                     MDIForm1.DefInstance.miCalcExper.Checked Then
-                    Dim maximumSPCnum As Short = 11
-                    Dim minimumSPCnum As Short = 12
+                    Dim maximumSPCnum As Short = gkNormDiffSPCNum
+                    Dim minimumSPCnum As Short = gkExperimentalSPCNum
 
                     ' By argument position, 11 is the lower bound and 12 the wrap target, so this
                     ' alternates between charts 11 and 12.
                     RotateSPCNum(OldSPCNum, NewSPCNum, maximumSPCnum, minimumSPCnum)
                 End If
 
-            Case 5
-                    Dim maximumSPCnum As Short = 15
-                    Dim minimumSPCnum As Short = 15
+            Case gkOnAverageForm
+                    Dim maximumSPCnum As Short = gkAverageSPCNum
+                    Dim minimumSPCnum As Short = gkAverageSPCNum
 
 
                     ' With both bounds at 15, the chart always returns to 15.
@@ -1056,7 +1056,7 @@ PointsFewer:
 
             ' Slot 12 always stores gIndexVal.Experimental, whatever Value was passed in.
             Select Case SPC
-                Case 12
+                Case gkExperimentalSPCNum
                     gDataArray(SPC, ArrayElementNum) = gIndexVal.Experimental
                 Case Else
                     gDataArray(SPC, ArrayElementNum) = Value
@@ -1092,7 +1092,7 @@ PointsFewer:
             ' The marker moves from the old chart to the new one. The X = -1 call handles the old
             ' chart, the position is copied and the old chart reset, and the X = -2 call draws on
             ' the new chart.
-            MoveMarker(FormX, OldSPCNum, -1, -1)
+            MoveMarker(FormX, OldSPCNum, gkMouseCalled, gkEraseMarker)
             gSpectra(NewSPCNum).DatPoint = gSpectra(OldSPCNum).DatPoint
             gSpectra(NewSPCNum).OldDatPoint = gSpectra(OldSPCNum).OldDatPoint
             gSpectra(NewSPCNum).MarkerActive = True
@@ -1101,7 +1101,7 @@ PointsFewer:
             gSpectra(OldSPCNum).OldDatPoint = 0
             gSpectra(OldSPCNum).MarkerActive = False
 
-            MoveMarker(FormX, NewSPCNum, -1, -2)
+            MoveMarker(FormX, NewSPCNum, gkMouseCalled, gkRedrawMarker)
         Else
             gSpectra(NewSPCNum).DatPoint = 0
             gSpectra(NewSPCNum).OldDatPoint = 0

@@ -122,9 +122,9 @@ Friend Class KineticDefsForm
         End Try
         ' CShort(True) is -1 in VB, so each flag is stored as 0 or -1. The Not tests in the Load
         ' handler depend on that.
-        gUseAverage(0) = CShort(rbRatioAverage.Checked)
-        gUseAverage(1) = CShort(rbNormDiffAverage.Checked)
-        gUseAverage(2) = CShort(rbExperAverage.Checked)
+        gUseAverage(gkRatioIndex) = CShort(rbRatioAverage.Checked)
+        gUseAverage(gkNormDiffIndex) = CShort(rbNormDiffAverage.Checked)
+        gUseAverage(gkExperimentalIndex) = CShort(rbExperAverage.Checked)
 
         ' All globals are set above first, so the file gets the new values.
         Call WriteIni()
@@ -154,23 +154,23 @@ Friend Class KineticDefsForm
         tbIntegral.Text = Str(gIndexVal.Integral)
         tbAverage.Text = Str(gIndexVal.Average)
 
-        rbRatioAverage.Checked = (gUseAverage(0) <> 0)
+        rbRatioAverage.Checked = (gUseAverage(gkRatioIndex) <> 0)
         ' Not here is bitwise on a Short, so this works only while the flag is 0 or -1. Not -1
         ' gives 0 and Not 0 gives -1, but a stored 1 gives Not 1 = -2, which is also nonzero.
-        rbRatioIntegral.Checked = ((Not gUseAverage(0)) <> 0)
-        rbNormDiffAverage.Checked = (gUseAverage(1) <> 0)
-        rbNormDiffIntegral.Checked = ((Not gUseAverage(1)) <> 0)
-        rbExperAverage.Checked = (gUseAverage(2) <> 0)
-        rbExperIntegral.Checked = ((Not gUseAverage(2)) <> 0)
+        rbRatioIntegral.Checked = ((Not gUseAverage(gkRatioIndex)) <> 0)
+        rbNormDiffAverage.Checked = (gUseAverage(gkNormDiffIndex) <> 0)
+        rbNormDiffIntegral.Checked = ((Not gUseAverage(gkNormDiffIndex)) <> 0)
+        rbExperAverage.Checked = (gUseAverage(gkExperimentalIndex) <> 0)
+        rbExperIntegral.Checked = ((Not gUseAverage(gkExperimentalIndex)) <> 0)
 
         tbNumerator.Focus()
         Cursor.Current = Cursors.Default
     End Sub
     Private Sub Button_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles btnKinDefCancel.KeyPress, btnKinDefOK.KeyPress
         Select Case Asc(e.KeyChar)
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
-            Case 13
+            Case KEY_ENTER
                 ' On the buttons, Enter acts only for the one that has focus.
                 If btnKinDefCancel.Focused() Then
                     Me.DialogResult = Windows.Forms.DialogResult.Cancel
@@ -186,17 +186,17 @@ Friend Class KineticDefsForm
     Private Sub NonButton_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbNumerator.KeyPress, tbDenominator.KeyPress, tbDerivative.KeyPress, tbIntegral.KeyPress, tbAverage.KeyPress, tbBand1.KeyPress, tbBand2.KeyPress, _
     tbBand3.KeyPress, tbBand4.KeyPress, tbBandX.KeyPress, tbBandY.KeyPress, lbOp1.KeyPress, lbOp2.KeyPress, lbOp3.KeyPress, rbExperAverage.KeyPress, rbExperIntegral.KeyPress, rbRatioAverage.KeyPress, rbRatioIntegral.KeyPress, rbNormDiffAverage.KeyPress, rbNormDiffIntegral.KeyPress
         Select Case Asc(e.KeyChar)
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
-            Case 13
+            Case KEY_ENTER
                 Call OK_Click(sender, CType(e, System.EventArgs))
         End Select
     End Sub
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Select Case Asc(e.KeyChar)
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
-            Case 13
+            Case KEY_ENTER
                 Call OK_Click(Me, CType(e, System.EventArgs))
         End Select
     End Sub

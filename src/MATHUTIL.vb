@@ -215,21 +215,21 @@ Module MATHUTIL
         'form designation.)
         'Change this at your risk (again, there is probably a better way to do this)
         Select Case SPCNum
-            Case <= 9 'Includes scan 9
+            Case <= gkRefSPCNum 'Includes scan 9
                 FormFromSPCNum = 0
-            Case 10
+            Case gkRatioSPCNum
                 FormFromSPCNum = 1
-            Case 11
+            Case gkNormDiffSPCNum
                 FormFromSPCNum = 2
-            Case 12
+            Case gkExperimentalSPCNum
                 FormFromSPCNum = 3
-            Case 13
+            Case gkDerivativeSPCNum
                 FormFromSPCNum = 4
-            Case 14
+            Case gkIntegralSPCNum
                 FormFromSPCNum = 5
-            Case 15
+            Case gkAverageSPCNum
                 FormFromSPCNum = 6
-            Case 16
+            Case gkDiagnosticsSPCNum
                 FormFromSPCNum = 7
         End Select
     End Function
@@ -470,7 +470,7 @@ Module MATHUTIL
         ' message and leaves.
         If MathOp = EUniSpecMath.eTransform And gTransFormA = 0 Then
         Else
-            MsgBox("Invalid File Name!", 48, "UniSpec")
+            MsgBox("Invalid File Name!", MsgBoxStyle.Exclamation, "UniSpec")
             Exit Sub
         End If
 
@@ -491,7 +491,7 @@ Module MATHUTIL
 
         If MathOp = EUniSpecMath.eTransform And gTransFormA = 0 Then
         Else
-            MsgBox("Invalid File Name!", 48, "UniSpec")
+            MsgBox("Invalid File Name!", MsgBoxStyle.Exclamation, "UniSpec")
             Exit Sub
         End If
 
@@ -501,13 +501,13 @@ Module MATHUTIL
 
         gnValidSpectra = 0
         If gnValidSpectra <> -1 Then
-            MsgBox("File Error!", 48, "UniSpec")
+            MsgBox("File Error!", MsgBoxStyle.Exclamation, "UniSpec")
             Exit Sub
         End If
 
         gnValidSpectra = 0
         If gnValidSpectra <> -1 Then
-            MsgBox("File Error!", 48, "UniSpec")
+            MsgBox("File Error!", MsgBoxStyle.Exclamation, "UniSpec")
             Exit Sub
         End If
 
@@ -785,7 +785,7 @@ Module MATHUTIL
             ReadFile(gnSPCNum)
             ' A failed read leaves before slot 0 is touched.
             If gnValidSpectra <> -1 Then
-                MsgBox("File Error in File2!", 48, "UniSpec")
+                MsgBox("File Error in File2!", MsgBoxStyle.Exclamation, "UniSpec")
                 Exit Sub
             End If
         End If
@@ -796,7 +796,7 @@ Module MATHUTIL
             gnValidSpectra = FALSE
             ReadFile(gnSPCNum)
             If gnValidSpectra <> -1 Then
-                MsgBox("File Error in File1!", 48, "UniSpec")
+                MsgBox("File Error in File1!", MsgBoxStyle.Exclamation, "UniSpec")
                 Exit Sub
             End If
         End If
@@ -825,29 +825,29 @@ Module MATHUTIL
                 ' A type 1 file is divided by its reference before the operation, and type 2 data
                 ' are used as read. Unless file 1 is type 1, a file of any other type is passed as
                 ' gRefArray, so its reference row is what gets combined.
-                Case 1     'Reflectance file 1
+                Case gkReflectanceSpectra     'Reflectance file 1
                     Select Case gSpectra(2).SpectraType
-                        Case 1 'Reflectance file 2
+                        Case gkReflectanceSpectra 'Reflectance file 2
                             DoOperationRefl(gDataArray, gDataArray)
-                        Case 2 'Absorption file 2
+                        Case gkRawSpectra 'Raw file 2
                             DoOperationReflFirstOp(gDataArray, gDataArray)
                         Case Else
                             DoOperationReflFirstOp(gDataArray, gDataArray)
                     End Select
-                Case 2   'Absorption file 1
+                Case gkRawSpectra   'Raw file 1
                     Select Case gSpectra(2).SpectraType
-                        Case 1 'Reflectance file 2
+                        Case gkReflectanceSpectra 'Reflectance file 2
                             DoOperationReflSecondOp(gDataArray, gDataArray)
-                        Case 2 'Absorption file 2
+                        Case gkRawSpectra 'Raw file 2
                             DoOperation(gDataArray, gDataArray)
                         Case Else
                             DoOperation(gDataArray, gRefArray)
                     End Select
                 Case Else
                     Select Case gSpectra(2).SpectraType
-                        Case 1 'Reflectance file 2
+                        Case gkReflectanceSpectra 'Reflectance file 2
                             DoOperationReflSecondOp(gRefArray, gDataArray)
-                        Case 2 'Absorption file 2
+                        Case gkRawSpectra 'Raw file 2
                             DoOperation(gRefArray, gDataArray)
                         Case Else
                             DoOperation(gRefArray, gRefArray)
@@ -913,7 +913,7 @@ Module MATHUTIL
             ' before it.
             ErrMsg = String.Format("{0} Error processing selected files.", ex.Message)
             DebugLogWriteLine(ErrMsg, ETrace.eBreif)
-            MsgBox(ErrMsg, 48, "UniSpec")
+            MsgBox(ErrMsg, MsgBoxStyle.Exclamation, "UniSpec")
         End Try
 
     End Sub
@@ -931,7 +931,7 @@ Module MATHUTIL
                 For i = FALSE To gSpectra(gnSPCNum).NumPoints - 1
                     gDataArray(gnSPCNum, i) = Array1(1, i) + Array2(2, i)
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
-                    If gSpectra(2).SpectraType = 3 Then
+                    If gSpectra(2).SpectraType = gkReferenceSpectra Then
                         gRefArray(gnSPCNum, i) = 1
                     Else
                         gRefArray(gnSPCNum, i) = 1
@@ -941,7 +941,7 @@ Module MATHUTIL
                 For i = FALSE To gSpectra(gnSPCNum).NumPoints - 1
                     gDataArray(gnSPCNum, i) = Array1(1, i) - Array2(2, i)
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
-                    If gSpectra(2).SpectraType = 3 Then
+                    If gSpectra(2).SpectraType = gkReferenceSpectra Then
                         gRefArray(gnSPCNum, i) = 1
                     Else
                         gRefArray(gnSPCNum, i) = 1
@@ -951,7 +951,7 @@ Module MATHUTIL
                 For i = FALSE To gSpectra(gnSPCNum).NumPoints - 1
                     gDataArray(gnSPCNum, i) = Array1(1, i) * Array2(2, i)
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
-                    If gSpectra(2).SpectraType = 3 Then
+                    If gSpectra(2).SpectraType = gkReferenceSpectra Then
                         gRefArray(gnSPCNum, i) = 1
                     Else
                         gRefArray(gnSPCNum, i) = 1
@@ -967,7 +967,7 @@ Module MATHUTIL
 
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
 
-                    If gSpectra(2).SpectraType = 3 Then
+                    If gSpectra(2).SpectraType = gkReferenceSpectra Then
                         gRefArray(gnSPCNum, i) = 1
                     Else
                         gRefArray(gnSPCNum, i) = 1
@@ -989,7 +989,7 @@ Module MATHUTIL
                 For i = FALSE To gSpectra(gnSPCNum).NumPoints - 1
                     gDataArray(gnSPCNum, i) = gTransFormA * Array1(1, i) + gTransFormB * Array2(2, i) + gTransFormC
                     gWaveArray(gnSPCNum, i) = gWaveArray(1, i)
-                    If gSpectra(2).SpectraType = 3 Then
+                    If gSpectra(2).SpectraType = gkReferenceSpectra Then
                         gRefArray(gnSPCNum, i) = 1
                     Else
                         gRefArray(gnSPCNum, i) = 1

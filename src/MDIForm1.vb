@@ -141,9 +141,9 @@ Public Class MDIForm1
         gIndexReset = -1
         gPrinterScale = 100
 
-        gFormSPCArray(0) = 0
-        gFormSPCArray(2) = 11
-        gFormSPCArray(5) = 15
+        gFormSPCArray(gkOnmdiform1) = 0
+        gFormSPCArray(gkOnNormDiffForm) = gkNormDiffSPCNum
+        gFormSPCArray(gkOnAverageForm) = gkAverageSPCNum
 
         gReqIntTime = 2000
         gReqNumtoa = 1
@@ -427,16 +427,14 @@ Public Class MDIForm1
     ''' errors are caught here; other exceptions reach the caller.
     ''' </summary>
     Public Sub Shutter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles btnShutter.Click
-        Dim i As Short
         Dim strBuffer As String
         Try
             Dim byteBuffer(0) As Byte
 
-            ' If no scan has been attempted yet, MMSPCAcqire runs once with code 17 before the
-            ' shutter command.
+            ' If no scan has been attempted yet, MMSPCAcqire runs once into the scratch slot before
+            ' the shutter command.
             If Not gScanAttempted Then
-                i = 17
-                MMSPCAcqire(i)
+                MMSPCAcqire(gkTempSPCNum)
             End If
             ' gCloseShutter flips between 0 and -1, so the <> 0 test here and the plain truth test
             ' in miSetupShutter_Click agree.
@@ -446,14 +444,14 @@ Public Class MDIForm1
                 btnShutter.Text = "Shutter Closed (8)"
                 DebugLogWriteLineTS("btnShutter_Click: sending close", ETrace.eVerbose)
 
-                byteBuffer(0) = 16
+                byteBuffer(0) = EUniSpecCommands.eCloseShutter
                 SerialPort.Output = byteBuffer
             Else
                 miShutter.Checked = False
                 btnShutter.Text = "Shutter Open (8)"
                 DebugLogWriteLineTS("btnShutter_Click: sending open", ETrace.eVerbose)
 
-                byteBuffer(0) = 32
+                byteBuffer(0) = EUniSpecCommands.eOpenShutter
                 SerialPort.Output = byteBuffer
             End If
 
@@ -672,7 +670,7 @@ Public Class MDIForm1
     ''' </summary>
     Private Sub miRawData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewRaw.Click
 
-        If gnSPCNum >= 8 Then
+        If gnSPCNum >= gkDarkSPCNum Then
             gnMainViewSpectraNumber = 0
         Else
             gnMainViewSpectraNumber = CInt(gnSPCNum)
@@ -681,7 +679,7 @@ Public Class MDIForm1
         gMarkerToView = CShort(gnMainViewSpectraNumber)
         gstrMainViewXLabel = ""
 
-        gFormSPCArray(0) = gnSPCNum
+        gFormSPCArray(gkOnmdiform1) = gnSPCNum
         gViewReflectanceOn = 0
         gViewAbsorbanceOn = 0
         SetRawReflectanceAbsorbanceUI()
@@ -690,7 +688,7 @@ Public Class MDIForm1
     End Sub
 
     Private Sub miReflectance_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewReflectance.Click
-        If gnSPCNum >= 8 Then
+        If gnSPCNum >= gkDarkSPCNum Then
             gnMainViewSpectraNumber = 0
         Else
             gnMainViewSpectraNumber = CInt(gnSPCNum)
@@ -699,7 +697,7 @@ Public Class MDIForm1
         gMarkerToView = CShort(gnMainViewSpectraNumber)
         gstrMainViewXLabel = ""
 
-        gFormSPCArray(0) = gnSPCNum
+        gFormSPCArray(gkOnmdiform1) = gnSPCNum
         gViewReflectanceOn = -1
         gViewAbsorbanceOn = 0
         SetRawReflectanceAbsorbanceUI()
@@ -708,7 +706,7 @@ Public Class MDIForm1
     End Sub
 
     Private Sub miAbsorbance_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewAbsorbance.Click
-        If gnSPCNum >= 8 Then
+        If gnSPCNum >= gkDarkSPCNum Then
             gnMainViewSpectraNumber = 0
         Else
             gnMainViewSpectraNumber = CInt(gnSPCNum)
@@ -717,7 +715,7 @@ Public Class MDIForm1
         gMarkerToView = CShort(gnMainViewSpectraNumber)
         gstrMainViewXLabel = ""
 
-        gFormSPCArray(0) = gnSPCNum
+        gFormSPCArray(gkOnmdiform1) = gnSPCNum
         gViewReflectanceOn = -1
         gViewAbsorbanceOn = -1
         SetRawReflectanceAbsorbanceUI()
@@ -730,11 +728,11 @@ Public Class MDIForm1
 
         ' Auto scale is forced on only for the Refresh below, which paints at once; the saved
         ' setting is restored afterwards. The Short temp holds True as -1.
-        temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(8))
-        gAutoScaleOnArray(FormFromSPCNum(8)) = True
+        temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(gkDarkSPCNum))
+        gAutoScaleOnArray(FormFromSPCNum(gkDarkSPCNum)) = True
 
-        gnMainViewSpectraNumber = 8
-        gMarkerToView = 8
+        gnMainViewSpectraNumber = gkDarkSPCNum
+        gMarkerToView = gkDarkSPCNum
         gstrMainViewXLabel = ""
 
         gViewReflectanceOn = 0
@@ -744,18 +742,18 @@ Public Class MDIForm1
 
         CheckViewItem(miViewDark)
         pbSpectraChart.Refresh()
-        gAutoScaleOnArray(FormFromSPCNum(8)) = temporaryAutoScaleValue
+        gAutoScaleOnArray(FormFromSPCNum(gkDarkSPCNum)) = temporaryAutoScaleValue
 
     End Sub
 
     Private Sub miReferenceView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewReference.Click
         Dim temporaryAutoScaleValue As Short
 
-        temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(9))
-        gAutoScaleOnArray(FormFromSPCNum(9)) = True
+        temporaryAutoScaleValue = gAutoScaleOnArray(FormFromSPCNum(gkRefSPCNum))
+        gAutoScaleOnArray(FormFromSPCNum(gkRefSPCNum)) = True
 
-        gnMainViewSpectraNumber = 9
-        gMarkerToView = 9
+        gnMainViewSpectraNumber = gkRefSPCNum
+        gMarkerToView = gkRefSPCNum
         gstrMainViewXLabel = ""
 
         gViewReflectanceOn = 0
@@ -765,7 +763,7 @@ Public Class MDIForm1
 
         CheckViewItem(miViewReference)
         pbSpectraChart.Refresh()
-        gAutoScaleOnArray(FormFromSPCNum(9)) = temporaryAutoScaleValue
+        gAutoScaleOnArray(FormFromSPCNum(gkRefSPCNum)) = temporaryAutoScaleValue
 
     End Sub
 
@@ -936,7 +934,7 @@ Public Class MDIForm1
 
         SetRawReflectanceAbsorbanceUI()
 
-        gFormSPCArray(0) = gnSPCNum
+        gFormSPCArray(gkOnmdiform1) = gnSPCNum
         gMarkerToView = gnSPCNum
         pbSpectraChart.Refresh()
 
@@ -947,15 +945,13 @@ Public Class MDIForm1
     ''' Menu twin of Shutter_Click; keep the two in step. This one also logs any other exception.
     ''' </summary>
     Private Sub miSetupShutter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miShutter.Click
-        Dim i As Short
         Dim strBuffer As String
         Try
 
             Dim byteBuffer(0) As Byte
 
             If Not gScanAttempted Then
-                i = 17
-                MMSPCAcqire(i)
+                MMSPCAcqire(gkTempSPCNum)
             End If
 
             gCloseShutter = Not gCloseShutter
@@ -964,13 +960,13 @@ Public Class MDIForm1
                 btnShutter.Text = "Shutter Closed (8)"
 
                 DebugLogWriteLineTS("miShutter_Click: sending close", ETrace.eVerbose)
-                byteBuffer(0) = 16
+                byteBuffer(0) = EUniSpecCommands.eCloseShutter
                 SerialPort.Output = byteBuffer
             Else
                 miShutter.Checked = False
                 btnShutter.Text = "Shutter Open (8)"
                 DebugLogWriteLineTS("miShutter_Click: sending open", ETrace.eVerbose)
-                byteBuffer(0) = 32
+                byteBuffer(0) = EUniSpecCommands.eOpenShutter
                 SerialPort.Output = byteBuffer
             End If
 
@@ -1066,8 +1062,8 @@ Public Class MDIForm1
                         For ptr = 0 To (gSpectra(gnSPCNum).NumPoints - 1)
                             ' Slot 9 is the reference. A zero reference point gives reflectance 1
                             ' instead of a division by zero.
-                            If gDataArray(9, ptr) Then
-                                gDataArray(gnSPCNum, ptr) = gDataArray(gnSPCNum, ptr) / gDataArray(9, ptr)
+                            If gDataArray(gkRefSPCNum, ptr) Then
+                                gDataArray(gnSPCNum, ptr) = gDataArray(gnSPCNum, ptr) / gDataArray(gkRefSPCNum, ptr)
                             Else
                                 gDataArray(gnSPCNum, ptr) = 1
                             End If
@@ -1077,7 +1073,7 @@ Public Class MDIForm1
                             If gDataArray(gnSPCNum, ptr) Then
                                 ' Absorbance is the log of reference over data. A zero data point
                                 ' or a non-positive ratio gives 0.
-                                gDataArray(gnSPCNum, ptr) = gDataArray(9, ptr) / gDataArray(gnSPCNum, ptr)
+                                gDataArray(gnSPCNum, ptr) = gDataArray(gkRefSPCNum, ptr) / gDataArray(gnSPCNum, ptr)
                                 If gDataArray(gnSPCNum, ptr) > 0 Then
                                     ' The base-10 log. Example: reference/data = 10 gives 1.
                                     gDataArray(gnSPCNum, ptr) = CSng(Math.Log10(gDataArray(gnSPCNum, ptr)))
@@ -1559,9 +1555,9 @@ Public Class MDIForm1
         CheckViewItem(miViewAverage)
         ' gMarkerToView holds the slot only for this Refresh and is reset to -1 after it. Slot 15
         ' is the average index chart.
-        gMarkerToView = 15
-        gStartSPCNum = 15
-        gnMainViewSpectraNumber = 15
+        gMarkerToView = gkAverageSPCNum
+        gStartSPCNum = gkAverageSPCNum
+        gnMainViewSpectraNumber = gkAverageSPCNum
         gstrMainViewXLabel = "Time (s)"
         gShowSpectra = True
         pbSpectraChart.Refresh()
@@ -1573,9 +1569,9 @@ Public Class MDIForm1
     Private Sub miViewRatio_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewRatio.Click
 
         CheckViewItem(miViewRatio)
-        gMarkerToView = 10
-        gStartSPCNum = 10
-        gnMainViewSpectraNumber = 10
+        gMarkerToView = gkRatioSPCNum
+        gStartSPCNum = gkRatioSPCNum
+        gnMainViewSpectraNumber = gkRatioSPCNum
         gstrMainViewXLabel = "Time (s)"
         gShowSpectra = True
         pbSpectraChart.Refresh()
@@ -1584,9 +1580,9 @@ Public Class MDIForm1
 
     Private Sub miViewNDI_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewNDI.Click
         CheckViewItem(miViewNDI)
-        gMarkerToView = 11
-        gStartSPCNum = 11
-        gnMainViewSpectraNumber = 11
+        gMarkerToView = gkNormDiffSPCNum
+        gStartSPCNum = gkNormDiffSPCNum
+        gnMainViewSpectraNumber = gkNormDiffSPCNum
         gstrMainViewXLabel = "Time (s)"
         gShowSpectra = True
         pbSpectraChart.Refresh()
@@ -1596,9 +1592,9 @@ Public Class MDIForm1
 
     Private Sub miViewExper_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewExper.Click
         CheckViewItem(miViewExper)
-        gMarkerToView = 12
-        gStartSPCNum = 12
-        gnMainViewSpectraNumber = 12
+        gMarkerToView = gkExperimentalSPCNum
+        gStartSPCNum = gkExperimentalSPCNum
+        gnMainViewSpectraNumber = gkExperimentalSPCNum
         gstrMainViewXLabel = "Time (s)"
         gShowSpectra = True
         pbSpectraChart.Refresh()
@@ -1610,9 +1606,9 @@ Public Class MDIForm1
     Private Sub miViewDeriv_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewDeriv.Click
 
         CheckViewItem(miViewDeriv)
-        gMarkerToView = 13
-        gStartSPCNum = 13
-        gnMainViewSpectraNumber = 13
+        gMarkerToView = gkDerivativeSPCNum
+        gStartSPCNum = gkDerivativeSPCNum
+        gnMainViewSpectraNumber = gkDerivativeSPCNum
         gstrMainViewXLabel = "Time (s)"
         gShowSpectra = True
         pbSpectraChart.Refresh()
@@ -1623,9 +1619,9 @@ Public Class MDIForm1
 
     Private Sub miViewIntegral_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewIntegral.Click
         CheckViewItem(miViewIntegral)
-        gMarkerToView = 14
-        gStartSPCNum = 14
-        gnMainViewSpectraNumber = 14
+        gMarkerToView = gkIntegralSPCNum
+        gStartSPCNum = gkIntegralSPCNum
+        gnMainViewSpectraNumber = gkIntegralSPCNum
         gstrMainViewXLabel = "Time (s)"
         gShowSpectra = True
         pbSpectraChart.Refresh()
@@ -1635,9 +1631,9 @@ Public Class MDIForm1
 
     Private Sub miViewDiag_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewDiag.Click
         CheckViewItem(miViewDiag)
-        gMarkerToView = 16
-        gStartSPCNum = 16
-        gnMainViewSpectraNumber = 16
+        gMarkerToView = gkDiagnosticsSPCNum
+        gStartSPCNum = gkDiagnosticsSPCNum
+        gnMainViewSpectraNumber = gkDiagnosticsSPCNum
         gstrMainViewXLabel = "Time (s)"
         gShowSpectra = True
         pbSpectraChart.Refresh()

@@ -231,9 +231,9 @@ Public Class MeasurePrefsDlg
 
         ' test for the various keys we want to capture
         Select Case nChar
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
-            Case 13
+            Case KEY_ENTER
                 Me.btnMeasurePrefsOK_Click(Me, e)
             Case Else
                 'do nothing
@@ -250,10 +250,10 @@ Public Class MeasurePrefsDlg
 
         ' test for the various keys we want to capture
         Select Case nChar
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
             ' On a button, Enter runs that button's own action rather than OK.
-            Case 13
+            Case KEY_ENTER
                 ' Enter Key --> Process Input
                 If btnMeasurePrefsCancel.Focused Then
                     Me.DialogResult = Windows.Forms.DialogResult.Cancel
@@ -280,7 +280,7 @@ Public Class MeasurePrefsDlg
 
         ' test for the various keys we want to capture
         Select Case nChar
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Case Else
                 'do nothing
@@ -294,10 +294,10 @@ Public Class MeasurePrefsDlg
         Dim nChar As Integer = Asc(e.KeyChar)
         ' test for the various keys we want to capture
         Select Case nChar
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
             ' Enter in any input field accepts the whole dialog.
-            Case 13
+            Case KEY_ENTER
                 btnMeasurePrefsOK_Click(sender, e)
             Case Else
                 'do nothing

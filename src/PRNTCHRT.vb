@@ -30,7 +30,7 @@ Module PRNTCHRT
         If [GLOBAL].gSpectra(SPCNum).NumPoints > 0 Then PixelPerPt = YMaxScale / [GLOBAL].gSpectra(SPCNum).NumPoints
 
         ' Zoom applies only to channels 0 to 7. Channels above 7 always use their own full range.
-        If [GLOBAL].gZoomOn And (SPCNum < 8) Then
+        If [GLOBAL].gZoomOn And (SPCNum < [GLOBAL].gkDarkSPCNum) Then
             MaxXval = [GLOBAL].gHighWavelength
             MinXval = [GLOBAL].gLowWavelength
         Else
@@ -59,7 +59,7 @@ Module PRNTCHRT
         ' The shift moves StartPt onto XOffSet. With StartPt 10, factor 10 and XOffSet 500, the
         ' shift is 400, and point 10 lands at 500.
         sngPointShift = XOffSet - sngRXAxisLblPos
-        If SPCNum > 7 Then
+        If SPCNum > [GLOBAL].gkMaxNumOverlays Then
         ElseIf [GLOBAL].gOLShown Then
             If (SPCNum <> 6) Then
             End If
@@ -118,22 +118,22 @@ Module PRNTCHRT
         TitleLines = 0
         ' Channel 12 also sets channel 11's grid so both share one frame. Channels 0 to 7 always
         ' share a single grid.
-        If SPCNum = 12 Then
-            [GLOBAL].gSpectra(11).LeftGridPos = GridLeft
-            [GLOBAL].gSpectra(11).RightGridPos = GridRight
-            [GLOBAL].gSpectra(11).UpperGridPos = GridTop
-            [GLOBAL].gSpectra(11).LowerGridPos = GridBottom
-            [GLOBAL].gSpectra(12).LeftGridPos = GridLeft
-            [GLOBAL].gSpectra(12).RightGridPos = GridRight
-            [GLOBAL].gSpectra(12).UpperGridPos = GridTop
-            [GLOBAL].gSpectra(12).LowerGridPos = GridBottom
-        ElseIf SPCNum > 7 Then
+        If SPCNum = [GLOBAL].gkExperimentalSPCNum Then
+            [GLOBAL].gSpectra([GLOBAL].gkNormDiffSPCNum).LeftGridPos = GridLeft
+            [GLOBAL].gSpectra([GLOBAL].gkNormDiffSPCNum).RightGridPos = GridRight
+            [GLOBAL].gSpectra([GLOBAL].gkNormDiffSPCNum).UpperGridPos = GridTop
+            [GLOBAL].gSpectra([GLOBAL].gkNormDiffSPCNum).LowerGridPos = GridBottom
+            [GLOBAL].gSpectra([GLOBAL].gkExperimentalSPCNum).LeftGridPos = GridLeft
+            [GLOBAL].gSpectra([GLOBAL].gkExperimentalSPCNum).RightGridPos = GridRight
+            [GLOBAL].gSpectra([GLOBAL].gkExperimentalSPCNum).UpperGridPos = GridTop
+            [GLOBAL].gSpectra([GLOBAL].gkExperimentalSPCNum).LowerGridPos = GridBottom
+        ElseIf SPCNum > [GLOBAL].gkMaxNumOverlays Then
             [GLOBAL].gSpectra(SPCNum).LeftGridPos = GridLeft
             [GLOBAL].gSpectra(SPCNum).RightGridPos = GridRight
             [GLOBAL].gSpectra(SPCNum).UpperGridPos = GridTop
             [GLOBAL].gSpectra(SPCNum).LowerGridPos = GridBottom
         Else
-            For i = 0 To 7
+            For i = 0 To [GLOBAL].gkMaxNumOverlays
                 [GLOBAL].gSpectra(i).LeftGridPos = GridLeft
                 [GLOBAL].gSpectra(i).RightGridPos = GridRight
                 [GLOBAL].gSpectra(i).UpperGridPos = GridTop
@@ -147,12 +147,12 @@ Module PRNTCHRT
         SixtyPctPos = [GLOBAL].gSpectra(SPCNum).UpperGridPos + [GLOBAL].gGridHeight * 0.39999998F
         FourtyPctPos = [GLOBAL].gSpectra(SPCNum).UpperGridPos + [GLOBAL].gGridHeight * 0.6F
         TwentyPctPos = [GLOBAL].gSpectra(SPCNum).UpperGridPos + [GLOBAL].gGridHeight * 0.8F
-        If SPCNum = 9 Then
+        If SPCNum = [GLOBAL].gkRefSPCNum Then
             If [GLOBAL].gDarkCorrectionOn Then
 
             End If
         End If
-        If SPCNum < 8 Then
+        If SPCNum < [GLOBAL].gkDarkSPCNum Then
             If Not [GLOBAL].gProcessing Then
                 If [GLOBAL].gViewReflectanceOn Then
                     If [GLOBAL].gViewAbsorbanceOn Then
@@ -167,9 +167,9 @@ Module PRNTCHRT
                 End If
             Else
                 Select Case [GLOBAL].gSpectra(2).SpectraType
-                    Case 1
+                    Case [GLOBAL].gkReflectanceSpectra
                         XAxisLabel = "(Reflectance)"
-                    Case 2
+                    Case [GLOBAL].gkRawSpectra
                         XAxisLabel = "(Raw Data)"
                     Case Else
                         XAxisLabel = "(Reference)"
@@ -199,19 +199,19 @@ Module PRNTCHRT
         End If
         ' Channel numbers outside 10 to 16 leave gPrintedTitle unchanged.
         Select Case SPCNum
-            Case 10
+            Case [GLOBAL].gkRatioSPCNum
                 [GLOBAL].gPrintedTitle = "Ratio"
-            Case 11
+            Case [GLOBAL].gkNormDiffSPCNum
                 [GLOBAL].gPrintedTitle = "Normalized Difference"
-            Case 12
+            Case [GLOBAL].gkExperimentalSPCNum
                 [GLOBAL].gPrintedTitle = "Experimental"
-            Case 13
+            Case [GLOBAL].gkDerivativeSPCNum
                 [GLOBAL].gPrintedTitle = "Derivative"
-            Case 14
+            Case [GLOBAL].gkIntegralSPCNum
                 [GLOBAL].gPrintedTitle = "Integral"
-            Case 15
+            Case [GLOBAL].gkAverageSPCNum
                 [GLOBAL].gPrintedTitle = "Average per bin"
-            Case 16
+            Case [GLOBAL].gkDiagnosticsSPCNum
                 [GLOBAL].gPrintedTitle = "Diagnostics"
         End Select
     End Sub
@@ -231,7 +231,7 @@ Module PRNTCHRT
         Dim MinXval As Single
         Dim MaxXval As Single
         Dim DataRange As Single
-        If [GLOBAL].gZoomOn And (SPCNum < 8) Then
+        If [GLOBAL].gZoomOn And (SPCNum < [GLOBAL].gkDarkSPCNum) Then
             MaxXval = [GLOBAL].gHighWavelength
             MinXval = [GLOBAL].gLowWavelength
         Else
@@ -319,7 +319,7 @@ Module PRNTCHRT
             AddTic = (PointCt - 1 - Fraction) / EleRange * [GLOBAL].gGridWidth + [GLOBAL].gSpectra(SPCNum).LeftGridPos - StartOffset + 1
             ' Tick placement stops once a tick would fall right of the grid.
             If AddTic > [GLOBAL].gSpectra(SPCNum).RightGridPos Then Exit Do
-            If (MDIForm1.DefInstance.miViewTS.Checked And ([GLOBAL].gStampTime = -1)) Or SPCNum < 10 Then
+            If (MDIForm1.DefInstance.miViewTS.Checked And ([GLOBAL].gStampTime = -1)) Or SPCNum < [GLOBAL].gkRatioSPCNum Then
                 LblWidth = Int(Len(Str(Int([GLOBAL].gWaveArray(SPCNum, PointCt)))) * CharWidth)
                 TicLabel = LTrim(Str(MinPoint))
             End If
@@ -431,7 +431,7 @@ Module PRNTCHRT
         If (ChartSize > 5000) Then
         End If
         On Error GoTo 0
-        If SPCNum < 8 Then [GLOBAL].gMdiform1StartSPCNum = [GLOBAL].gStartSPCNum
+        If SPCNum < [GLOBAL].gkDarkSPCNum Then [GLOBAL].gMdiform1StartSPCNum = [GLOBAL].gStartSPCNum
         If [GLOBAL].gMarkerToView = -1 Then
             [GLOBAL].gMarkerToView = SPCNum
         End If
@@ -441,7 +441,7 @@ Module PRNTCHRT
         End If
 
         ' ********************************** Draw The Spectral Grid *****************************************
-        If (SPCNum > 7) And Not (SPCNum = 12) Then
+        If (SPCNum > [GLOBAL].gkMaxNumOverlays) And Not (SPCNum = [GLOBAL].gkExperimentalSPCNum) Then
             MinSPCNum = SPCNum
         Else
             MinSPCNum = [GLOBAL].gStartSPCNum
@@ -453,7 +453,7 @@ Module PRNTCHRT
         ' When the start channel is above SPCNum the channels wrap around: start 6 and SPCNum 2
         ' draw 6, 7, 0, 1, 2.
         If MinSPCNum > SPCNum Then
-            For j = MinSPCNum To 7
+            For j = MinSPCNum To [GLOBAL].gkMaxNumOverlays
                 PrinterDrawDataOnChart(j)
             Next j
             For j = 0 To SPCNum

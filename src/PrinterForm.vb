@@ -44,12 +44,12 @@ Friend Class PrinterForm
     Private Sub PrinterForm_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
 
-        If KeyAscii = 27 Then ' Escape
+        If KeyAscii = KEY_ESCAPE Then ' Escape
             ' Escape closes the shared instance rather than Me.
             DefInstance.Close()
         End If
 
-        If KeyAscii = 13 Then ' Enter
+        If KeyAscii = KEY_ENTER Then ' Enter
             PrintForms()
         End If
 
@@ -83,7 +83,7 @@ Friend Class PrinterForm
                 ' When there are more overlays than slots before gnSPCNum, the start is clamped to
                 ' slot 0.
                 If gStartSPCNum < 0 Then gStartSPCNum = 0
-                gnOnFormX = 0
+                gnOnFormX = gkOnmdiform1
                 Call PRNTCHRT.PrinterShowSpectra(gnSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
@@ -114,79 +114,65 @@ Friend Class PrinterForm
             End If
 
             ' Slots 10 to 16 hold the time-based results, one fixed slot per window.
-            If PrinterForm.DefInstance.RatioChk.CheckState And (gSpectra(10).NumPoints > 0) Then
+            If PrinterForm.DefInstance.RatioChk.CheckState And (gSpectra(gkRatioSPCNum).NumPoints > 0) Then
                 Dim sAxisLabel As String
-                Dim Index As Short
                 gPageNum = gPageNum + 1
                 sAxisLabel = "Time" 'THE X AXIS VALUES ARE TIME, NOT WAVELENGTH.
-                Index = 10
-                Call PRNTCHRT.PrinterShowSpectra(Index, sAxisLabel, gPageNum)
+                Call PRNTCHRT.PrinterShowSpectra(gkRatioSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
             End If
 
-            If PrinterForm.DefInstance.NormDiffChk.CheckState And (gSpectra(11).NumPoints > 0) Then
+            If PrinterForm.DefInstance.NormDiffChk.CheckState And (gSpectra(gkNormDiffSPCNum).NumPoints > 0) Then
                 Dim sAxisLabel As String
-                Dim Index As Short
                 gPageNum = gPageNum + 1
                 sAxisLabel = "Time" 'THE X AXIS VALUES ARE TIME, NOT WAVELENGTH.
-                Index = 11
-                Call PRNTCHRT.PrinterShowSpectra(Index, sAxisLabel, gPageNum)
+                Call PRNTCHRT.PrinterShowSpectra(gkNormDiffSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
             End If
 
-            If PrinterForm.DefInstance.ExperimentalChk.CheckState And (gSpectra(12).NumPoints > 0) Then
+            If PrinterForm.DefInstance.ExperimentalChk.CheckState And (gSpectra(gkExperimentalSPCNum).NumPoints > 0) Then
                 Dim sAxisLabel As String
-                Dim Index As Short
                 gPageNum = gPageNum + 1
                 sAxisLabel = "Time" 'THE X AXIS VALUES ARE TIME, NOT WAVELENGTH.
-                Index = 12
-                Call PRNTCHRT.PrinterShowSpectra(Index, sAxisLabel, gPageNum)
+                Call PRNTCHRT.PrinterShowSpectra(gkExperimentalSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
             End If
 
-            If PrinterForm.DefInstance.DerivChk.CheckState And (gSpectra(13).NumPoints > 0) Then
+            If PrinterForm.DefInstance.DerivChk.CheckState And (gSpectra(gkDerivativeSPCNum).NumPoints > 0) Then
                 Dim sAxisLabel As String
-                Dim Index As Short
                 gPageNum = gPageNum + 1
                 sAxisLabel = "Time" 'THE X AXIS VALUES ARE TIME, NOT WAVELENGTH.
-                Index = 13
-                Call PRNTCHRT.PrinterShowSpectra(Index, sAxisLabel, gPageNum)
+                Call PRNTCHRT.PrinterShowSpectra(gkDerivativeSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
             End If
 
-            If PrinterForm.DefInstance.IntegralChk.CheckState And (gSpectra(14).NumPoints > 0) Then
+            If PrinterForm.DefInstance.IntegralChk.CheckState And (gSpectra(gkIntegralSPCNum).NumPoints > 0) Then
                 Dim sAxisLabel As String
-                Dim Index As Short
                 gPageNum = gPageNum + 1
                 sAxisLabel = "Time" 'THE X AXIS VALUES ARE TIME, NOT WAVELENGTH.
-                Index = 14
-                Call PRNTCHRT.PrinterShowSpectra(Index, sAxisLabel, gPageNum)
+                Call PRNTCHRT.PrinterShowSpectra(gkIntegralSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
             End If
 
-            If PrinterForm.DefInstance.AverageChk.CheckState And (gSpectra(15).NumPoints > 0) Then
+            If PrinterForm.DefInstance.AverageChk.CheckState And (gSpectra(gkAverageSPCNum).NumPoints > 0) Then
                 Dim sAxisLabel As String
-                Dim Index As Short
                 gPageNum = gPageNum + 1
                 sAxisLabel = "Time" 'THE X AXIS VALUES ARE TIME, NOT WAVELENGTH.
-                Index = 15
-                Call PRNTCHRT.PrinterShowSpectra(Index, sAxisLabel, gPageNum)
+                Call PRNTCHRT.PrinterShowSpectra(gkAverageSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
             End If
 
-            If PrinterForm.DefInstance.DiagnosticsChk.CheckState And (gSpectra(16).NumPoints > 0) Then
+            If PrinterForm.DefInstance.DiagnosticsChk.CheckState And (gSpectra(gkDiagnosticsSPCNum).NumPoints > 0) Then
                 Dim sAxisLabel As String
-                Dim Index As Short
                 gPageNum = gPageNum + 1
                 sAxisLabel = "Time" 'THE X AXIS VALUES ARE TIME, NOT WAVELENGTH.
-                Index = 16
-                Call PRNTCHRT.PrinterShowSpectra(Index, sAxisLabel, gPageNum)
+                Call PRNTCHRT.PrinterShowSpectra(gkDiagnosticsSPCNum, sAxisLabel, gPageNum)
                 If gPageNum / 2 = gPageNum \ 2 Then
                 End If
             End If

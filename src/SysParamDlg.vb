@@ -43,9 +43,9 @@ Public Class SysParamDlg
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
 
         Select Case Asc(e.KeyChar)
-            Case 27         'escape keydown behavior
+            Case KEY_ESCAPE         'escape keydown behavior
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
-            Case 13         'enter keydown behavior
+            Case KEY_ENTER         'enter keydown behavior
                 Me.DialogResult = Windows.Forms.DialogResult.OK
         End Select
 
@@ -55,9 +55,9 @@ Public Class SysParamDlg
     Private Sub NonButton_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbCoefC.KeyPress, tbCoefB.KeyPress, tbCoefA.KeyPress, cbxComPort.KeyPress, ckbxDarkCorrection.KeyPress, ckbxBeep.KeyPress
 
         Select Case Asc(e.KeyChar)
-            Case 27         'escape keydown behavior
+            Case KEY_ESCAPE         'escape keydown behavior
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
-            Case 13         'enter keydown behavior
+            Case KEY_ENTER         'enter keydown behavior
                 Me.DialogResult = Windows.Forms.DialogResult.OK
         End Select
 
@@ -68,9 +68,9 @@ Public Class SysParamDlg
     Private Sub Button_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles btnSysParamCancel.KeyPress, btnSysParamOK.KeyPress
 
         Select Case Asc(e.KeyChar)
-            Case 27         'escape keydown behavior
+            Case KEY_ESCAPE         'escape keydown behavior
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
-            Case 13         'enter keydown behavior
+            Case KEY_ENTER         'enter keydown behavior
                 ' Enter on a button takes the result of whichever button has focus; if neither is
                 ' focused, the dialog stays open.
                 If btnSysParamOK.Focused Then

@@ -76,9 +76,9 @@ Friend Class TransDlgForm
 		Dim KeyAscii As Short = Asc(e.KeyChar)
 		
 		' Escape cancels. Enter stores the factors before closing with OK.
-		If KeyAscii = 27 Then
+		If KeyAscii = KEY_ESCAPE Then
             Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
-		ElseIf KeyAscii = 13 Then 
+		ElseIf KeyAscii = KEY_ENTER Then 
 			ValidateABC()
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
 		End If
@@ -89,9 +89,9 @@ Friend Class TransDlgForm
         KeyAscii = Asc(e.KeyChar)
 
         Select Case KeyAscii
-            Case 27
+            Case KEY_ESCAPE
                 Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
-            Case 13
+            Case KEY_ENTER
                 ' Enter closes the dialog here only when a button has focus. In the text boxes
                 ' this handler ignores it.
                 If Me.btnTransDlgOk.Focused Then
