@@ -550,7 +550,7 @@ Module ACQUIRE
     Sub SelectRoutine(ByRef KeyAscii As Int16, ByRef XAxisLabel As String)
         Dim lCurrentKey As String
 
-        lCurrentKey = CType(UCase(Chr(KeyAscii)), String)
+        lCurrentKey = UCase(Chr(KeyAscii))
 
         Select Case lCurrentKey
             Case "M"    ' Toggle marker.
@@ -1498,7 +1498,7 @@ Module ACQUIRE
 
                 ' Example: bytes 131, 2 give a1 = 3 and a2 = 2, so 2 * 64 + 3 = 131. A single byte
                 ' 70 has the sign bit set and gives -(70 - 64) = -6.
-                BinaryParams = (CType(a4 * 1048576, Int32)) + (a3 * 8192) + (a2 * 64)
+                BinaryParams = (a4 * 1048576) + (a3 * 8192) + (a2 * 64)
 
                 If (a1 > 63) Then
                     Gross = ((0 - BinaryParams) - a1) + 64
@@ -1519,7 +1519,7 @@ Module ACQUIRE
             ' Example: 2 and 144 give (2 * 256 + 144) * 0.00975, about 6.40 volts.
             pxl = pxl + 1
 
-            gVoltage = CType(gCompBuf(pxl) * NumPts, Int32)
+            gVoltage = gCompBuf(pxl) * NumPts
             pxl = pxl + 1
             gVoltage = gVoltage + gCompBuf(pxl)
             gVoltage = gVoltage * 0.00975
@@ -1726,7 +1726,7 @@ Module ACQUIRE
             If gBeepOn Then gSoundPlayer.Play()
             ' Example: a range of 600 gives 45000 / 600 = 75, so the time becomes 40 * 75 = 3000.
             ' A range of 9000 gives 5, so 200.
-            MaxADVal = CType(45000 / (gSpectra(gkTempSPCNum).MaxY - gSpectra(gkTempSPCNum).MinY), Single)
+            MaxADVal = 45000 / (gSpectra(gkTempSPCNum).MaxY - gSpectra(gkTempSPCNum).MinY)
 
             ' Fool program into displaying all the data when auto setting integration.
             gIntegTime = CType((40 * MaxADVal), Int32)

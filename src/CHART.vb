@@ -28,7 +28,7 @@ Module CHART
                 lLowWavelength = gSpectra(aSPCNum).MinX
                 lHighWavelength = gSpectra(aSPCNum).MaxX
             End If
-            gGridWidth = CShort(gSpectra(aSPCNum).RightGridPos - gSpectra(aSPCNum).LeftGridPos)
+            gGridWidth = gSpectra(aSPCNum).RightGridPos - gSpectra(aSPCNum).LeftGridPos
             ' Fewer than two points cannot be scaled. The index estimate below also divides by the
             ' distance between the first and last wavelength.
             If gSpectra(aSPCNum).NumPoints < 2 Then
@@ -199,8 +199,8 @@ Module CHART
             ' Manual scale replaces only the axis bounds. MinY and MaxY below still hold the data
             ' extremes.
             If Not gAutoScaleOnArray(FormFromSPCNum(aSPCNum)) Then
-                lBaseLine = CSng(gManScaleMinYArray(FormFromSPCNum(aSPCNum)))
-                lTop = CSng(gManScaleMaxYArray(FormFromSPCNum(aSPCNum)))
+                lBaseLine = gManScaleMinYArray(FormFromSPCNum(aSPCNum))
+                lTop = gManScaleMaxYArray(FormFromSPCNum(aSPCNum))
             End If
 
             If lTop <> lBaseLine Then
@@ -336,7 +336,7 @@ Module CHART
                     gEndElement -= CShort(1)
                 End While
                 '
-                Dim iSpread As Short = CShort(gEndElement - gStartElement)
+                Dim iSpread As Short = gEndElement - gStartElement
                 ' A single visible sample would make the pixel step a division by zero.
                 If iSpread = 0 Then
                     iSpread = 1
@@ -465,7 +465,7 @@ Module CHART
 
             ' gGridHeight is a shared global that Autoscale and ShowSpectra divide by. DrawGrid
             ' must run before them, which ShowSpectra does by calling it first.
-            gGridHeight = CShort(gSpectra(aSPCNum).LowerGridPos - gSpectra(aSPCNum).UpperGridPos)
+            gGridHeight = gSpectra(aSPCNum).LowerGridPos - gSpectra(aSPCNum).UpperGridPos
 
             'Create 5 Tick marks for y axis.
             EightyPctPos = CShort(gSpectra(aSPCNum).UpperGridPos + gGridHeight * 0.19999999!)
@@ -581,13 +581,13 @@ Module CHART
 
                 'Done with bottom center and on to the last location. On the right use the values originally setup as the constants
                 'bottom right is to the left just a ways from the IGride JPos 
-                XPos = CInt((ChartXPos + ChartWidth) - 150)
+                XPos = (ChartXPos + ChartWidth) - 150
                 aGC.DrawString("Overlay   :  " & CStr(aSPCNum), myFont, myBrush, XPos, YPos)
                 ' The second status row sits one text line above the first.
                 YPos = YPos - iStampPos
                 ' Example: gIntensity 755 shows as 75.5%.
                 aGC.DrawString("Vsource  :  " & gIntensity / 10 & "%", myFont, myBrush, XPos, YPos)
-                XPos = CInt(ChartXPos + 10)
+                XPos = ChartXPos + 10
                 aGC.DrawString("Scans to Average: " & gNumToAverage, myFont, myBrush, XPos, YPos)
 
             End If 'reflectance
@@ -642,7 +642,7 @@ Module CHART
             End If
             ' This repeats Autoscale's index search and writes the same globals gGridWidth,
             ' gLowerEle and gUpperEle.
-            gGridWidth = CShort(gSpectra(aSPCNum).RightGridPos - gSpectra(aSPCNum).LeftGridPos)
+            gGridWidth = gSpectra(aSPCNum).RightGridPos - gSpectra(aSPCNum).LeftGridPos
             If gSpectra(aSPCNum).NumPoints < 2 Then
                 Exit Sub
             End If
@@ -691,7 +691,7 @@ Module CHART
             mynXDelta = FindInterval(lSpread)
             ' Tick k sits at wavelength k * mynXDelta. Example: high 1000, interval 50 gives 21.
             Dim myiFinalTick As Integer = CInt(Int(lHighWavelength / mynXDelta) + 1)
-            myiV = CShort(0)
+            myiV = 0
             '
             '   find first tick
             While gWaveArray(aSPCNum, myiV) < lLowWavelength
@@ -749,12 +749,12 @@ Module CHART
                 '   interpolate actual x value
                 If myiV <> 0 Then
                     ' When myiV is 0 the previous step size is kept, and the next test ignores it.
-                    mynPPE = CSng(gWaveArray(aSPCNum, myiV) - gWaveArray(aSPCNum, myiV - 1))
+                    mynPPE = gWaveArray(aSPCNum, myiV) - gWaveArray(aSPCNum, myiV - 1)
                 End If
                 If myiV <> 0 And mynPPE <> 0 Then
                     ' Fraction of a sample step between the tick and the sample. Example: samples
                     ' at 499 and 502 with a tick at 500 give (502 - 500) / 3 = 0.667.
-                    mynIncrement = CSng((gWaveArray(aSPCNum, myiV) - mynxpos) / mynPPE)
+                    mynIncrement = (gWaveArray(aSPCNum, myiV) - mynxpos) / mynPPE
                 Else
                     mynIncrement = 0.0!
                 End If
@@ -844,11 +844,11 @@ Module CHART
             myOFFSET = CShort(aGC.MeasureString("8", myFont).Height / 2)
             ' Paints over the previous Y labels with the background colour before new ones are
             ' written.
-            aGC.FillRectangle(myBlankBrush, 0, CShort(gSpectra(aSPCNum).UpperGridPos - myOFFSET) + 25, gSpectra(aSPCNum).LeftGridPos - 75, CShort(gSpectra(aSPCNum).LowerGridPos - gSpectra(aSPCNum).UpperGridPos - myOFFSET) + 25)
+            aGC.FillRectangle(myBlankBrush, 0, gSpectra(aSPCNum).UpperGridPos - myOFFSET + 25, gSpectra(aSPCNum).LeftGridPos - 75, gSpectra(aSPCNum).LowerGridPos - gSpectra(aSPCNum).UpperGridPos - myOFFSET + 25)
             
             lBase = gSpectra(aSPCNum).GridMinY
             lData = gSpectra(aSPCNum).GridMaxY
-            gGridHeight = CShort(gSpectra(aSPCNum).LowerGridPos - gSpectra(aSPCNum).UpperGridPos)
+            gGridHeight = gSpectra(aSPCNum).LowerGridPos - gSpectra(aSPCNum).UpperGridPos
             'calibrate all four corners on the chart.
             EightyPctPos = CShort(gSpectra(aSPCNum).UpperGridPos + gGridHeight * 0.19999999!)
             SixtyPctPos = CShort(gSpectra(aSPCNum).UpperGridPos + gGridHeight * 0.39999998!)
@@ -858,8 +858,8 @@ Module CHART
                 ' ChartXPos and ChartYPos are module-level and act as the text cursor for
                 ' WriteNumber. They are moved here for each label, and DrawGrid recalculates them
                 ' on its next call.
-                ChartXPos = CShort(5)
-                ChartYPos = CShort(0)
+                ChartXPos = 5
+                ChartYPos = 0
                 If gViewReflectanceOn Then
                     If gViewAbsorbanceOn Then
                         aGC.DrawString("log Io/I", myFont, myBrush, ChartXPos, ChartYPos)
@@ -872,17 +872,17 @@ Module CHART
             ChartYPos = gSpectra(aSPCNum).UpperGridPos ' how and why are you calibrating to the upperGrid position?-----
             Dim lLabelValue As Single = lData
             WriteNumber(aGC, lLabelValue, lData, lBase)
-            ChartYPos = CShort(EightyPctPos - myOFFSET)
+            ChartYPos = EightyPctPos - myOFFSET
             ' Example: base 0, top 2 gives 1.6 on the 80% line.
             lLabelValue = lBase + (lData - lBase) * 0.8
             WriteNumber(aGC, lLabelValue, lData, lBase)
-            ChartYPos = CShort(SixtyPctPos - myOFFSET)
+            ChartYPos = SixtyPctPos - myOFFSET
             lLabelValue = lBase + (lData - lBase) * 0.6
             WriteNumber(aGC, lLabelValue, lData, lBase)
-            ChartYPos = CShort(FourtyPctPos - myOFFSET)
+            ChartYPos = FourtyPctPos - myOFFSET
             lLabelValue = lBase + (lData - lBase) * 0.4
             WriteNumber(aGC, lLabelValue, lData, lBase)
-            ChartYPos = CShort(TwentyPctPos - myOFFSET)
+            ChartYPos = TwentyPctPos - myOFFSET
             lLabelValue = lBase + (lData - lBase) * 0.2
             WriteNumber(aGC, lLabelValue, lData, lBase)
             'Ipos is where the lower axis is
@@ -1024,19 +1024,19 @@ Module CHART
             For lCount = 0 To gkMaxNumOverlays
                 Autoscale(lCount)
             Next
-            lMinY = CSng(gSpectra(iStartSPCNum).GridMinY)
-            lMaxY = CSng(gSpectra(iStartSPCNum).GridMaxY)
+            lMinY = gSpectra(iStartSPCNum).GridMinY
+            lMaxY = gSpectra(iStartSPCNum).GridMaxY
             For lCount = 0 To gkMaxNumOverlays
                 If gSpectra(lCount).GridMinY < lMinY Then
-                    lMinY = CSng(gSpectra(lCount).GridMinY)
+                    lMinY = gSpectra(lCount).GridMinY
                 End If
                 If gSpectra(lCount).GridMaxY > lMaxY Then
-                    lMaxY = CSng(gSpectra(lCount).GridMaxY)
+                    lMaxY = gSpectra(lCount).GridMaxY
                 End If
             Next
             ' All overlays share one axis. Example: gGridHeight 200, common range 0 to 4 gives 50
             ' pixels per unit.
-            lYScaleFactor = CSng(gGridHeight / (lMaxY - lMinY))
+            lYScaleFactor = gGridHeight / (lMaxY - lMinY)
 
             For lCount = 0 To gkMaxNumOverlays
                 gSpectra(lCount).GridMinY = lMinY
@@ -1061,18 +1061,18 @@ Module CHART
                 ' left behind.
                 Autoscale(lCount)
             Next lCount
-            lMinY = CSng(gSpectra(iStartSPCNum).GridMinY)
-            lMaxY = CSng(gSpectra(iStartSPCNum).GridMaxY)
+            lMinY = gSpectra(iStartSPCNum).GridMinY
+            lMaxY = gSpectra(iStartSPCNum).GridMaxY
             For lCount = iStartSPCNum To aSPCNum
                 'is this being used to hold this data?What for-----you need the range overlay
                 If gSpectra(lCount).GridMinY < lMinY Then
-                    lMinY = CSng(gSpectra(lCount).GridMinY)
+                    lMinY = gSpectra(lCount).GridMinY
                 End If
                 If gSpectra(lCount).GridMaxY > lMaxY Then
-                    lMaxY = CSng(gSpectra(lCount).GridMaxY)
+                    lMaxY = gSpectra(lCount).GridMaxY
                 End If
             Next lCount
-            lYScaleFactor = CSng(gGridHeight / (lMaxY - lMinY))
+            lYScaleFactor = gGridHeight / (lMaxY - lMinY)
             For lCount = iStartSPCNum To aSPCNum
                 gSpectra(lCount).GridMinY = lMinY
                 gSpectra(lCount).GridMaxY = lMaxY

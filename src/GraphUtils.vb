@@ -367,7 +367,7 @@ Try
 
         ' Zoom limits apply only to spectra below 8. Index charts always use their own MinX and
         ' MaxX.
-        If CType(gZoomOn And Not aSPC >= gkDarkSPCNum, Short) Then
+        If gZoomOn And Not aSPC >= gkDarkSPCNum Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else
@@ -499,7 +499,7 @@ End Try
         Dim newx As Single
         Dim newy As Single
 
-        If CType(gZoomOn And Not aSPC >= gkDarkSPCNum, Short) Then
+        If gZoomOn And Not aSPC >= gkDarkSPCNum Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else
@@ -578,7 +578,7 @@ End Try
         Dim newx As Single
         Dim newy As Single
 
-        If CType(gZoomOn And Not aSPC >= gkDarkSPCNum, Short) Then
+        If gZoomOn And Not aSPC >= gkDarkSPCNum Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else
@@ -665,7 +665,7 @@ End Try
         'here we go...
         Dim newx As Single
         Dim newy As Single
-        If CType(gZoomOn And Not SPCNum >= gkDarkSPCNum, Short) Then
+        If gZoomOn And Not SPCNum >= gkDarkSPCNum Then
             newy = gHighWavelength
             newx = gLowWavelength
         Else

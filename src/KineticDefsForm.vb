@@ -146,9 +146,9 @@ Friend Class KineticDefsForm
         tbBand4.Text = Str(gIndexVal.Band4)
 
         ' The stored index must be -1..3, or setting SelectedIndex throws.
-        lbOp1.SelectedIndex = CInt(gIndexVal.Op1)
-        lbOp2.SelectedIndex = CInt(gIndexVal.Op2)
-        lbOp3.SelectedIndex = CInt(gIndexVal.Op3)
+        lbOp1.SelectedIndex = gIndexVal.Op1
+        lbOp2.SelectedIndex = gIndexVal.Op2
+        lbOp3.SelectedIndex = gIndexVal.Op3
 
         tbDerivative.Text = Str(gIndexVal.Derivative)
         tbIntegral.Text = Str(gIndexVal.Integral)
@@ -175,7 +175,7 @@ Friend Class KineticDefsForm
                 If btnKinDefCancel.Focused() Then
                     Me.DialogResult = Windows.Forms.DialogResult.Cancel
                 ElseIf btnKinDefOK.Focused() Then
-                    Call OK_Click(sender, CType(e, System.EventArgs))
+                    Call OK_Click(sender, e)
                 End If
         End Select
     End Sub
@@ -189,7 +189,7 @@ Friend Class KineticDefsForm
             Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Case KEY_ENTER
-                Call OK_Click(sender, CType(e, System.EventArgs))
+                Call OK_Click(sender, e)
         End Select
     End Sub
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
@@ -197,7 +197,7 @@ Friend Class KineticDefsForm
             Case KEY_ESCAPE
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Case KEY_ENTER
-                Call OK_Click(Me, CType(e, System.EventArgs))
+                Call OK_Click(Me, e)
         End Select
     End Sub
 End Class

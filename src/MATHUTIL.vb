@@ -586,7 +586,7 @@ Module MATHUTIL
         If gnValidSpectra = -1 Then
             gNumOverlays = 0
             gStartSPCNum = gnSPCNum
-            CType(pbSpectraChart, Control).Refresh()
+            pbSpectraChart.Refresh()
             If gBeepOn Then gSoundPlayer.Play()
             gNumOverlays = 1
             If gAutoSaveOn Then

@@ -673,7 +673,7 @@ Public Class MDIForm1
         If gnSPCNum >= gkDarkSPCNum Then
             gnMainViewSpectraNumber = 0
         Else
-            gnMainViewSpectraNumber = CInt(gnSPCNum)
+            gnMainViewSpectraNumber = gnSPCNum
         End If
 
         gMarkerToView = CShort(gnMainViewSpectraNumber)
@@ -691,7 +691,7 @@ Public Class MDIForm1
         If gnSPCNum >= gkDarkSPCNum Then
             gnMainViewSpectraNumber = 0
         Else
-            gnMainViewSpectraNumber = CInt(gnSPCNum)
+            gnMainViewSpectraNumber = gnSPCNum
         End If
 
         gMarkerToView = CShort(gnMainViewSpectraNumber)
@@ -709,7 +709,7 @@ Public Class MDIForm1
         If gnSPCNum >= gkDarkSPCNum Then
             gnMainViewSpectraNumber = 0
         Else
-            gnMainViewSpectraNumber = CInt(gnSPCNum)
+            gnMainViewSpectraNumber = gnSPCNum
         End If
 
         gMarkerToView = CShort(gnMainViewSpectraNumber)
@@ -880,7 +880,7 @@ Public Class MDIForm1
         ' Whatever SaveNum holds after SaveFile becomes the main view slot.
         SaveNum = CType(gnMainViewSpectraNumber, Short)
         SaveFile(SaveNum)
-        gnMainViewSpectraNumber = CInt(SaveNum)
+        gnMainViewSpectraNumber = SaveNum
 
 
     End Sub

@@ -18,7 +18,7 @@ Friend Class PrinterForm
         ' is 320 - 225 = 95.
         Me.Location = New Point((MDIForm1.DefInstance.Width / 2) - (Me.Width / 2), (MDIForm1.DefInstance.Height / 2) - (Me.Height / 2))
         Cursor.Current = Cursors.Default
-        btnPrintCancel.DialogResult = CType(DialogResult.Cancel, System.Windows.Forms.DialogResult)
+        btnPrintCancel.DialogResult = DialogResult.Cancel
     End Sub
 
     Public Shared Property DefInstance() As PrinterForm
@@ -185,7 +185,7 @@ Friend Class PrinterForm
             End If
             On Error GoTo 0
             ' On a modal dialog, setting DialogResult closes it and returns OK to the caller.
-            Me.DialogResult = CType(DialogResult.OK, System.Windows.Forms.DialogResult)
+            Me.DialogResult = DialogResult.OK
             Exit Sub
 pErr:
             MsgBox("Printer Error", MsgBoxStyle.ApplicationModal + MsgBoxStyle.Exclamation, "UniSpec")
