@@ -626,11 +626,9 @@ Module ACQUIRE
     ''' </summary>
     Sub ThreeBeep()
         gSoundPlayer.Play()
-        Dim intmp As Short = 80
-        delay(intmp)
+        delay(80)
         gSoundPlayer.Play()
-        intmp = 80
-        delay(intmp)
+        delay(80)
         gSoundPlayer.Play()
     End Sub
     ''' <summary>

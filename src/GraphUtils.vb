@@ -6,13 +6,13 @@ Module GraphUtils
 
         Try
             Dim X As Single 'used to integrate average filter
-            Dim NDF As Single 'used to integrate average filter
+            Dim Band3Average As Single 'used to integrate average filter
             Dim Y As Single 'used to integrate average filter
-            Dim Z As Single 'used to integrate average filter
-            Dim DiagnosticAverage As Single 'used to integrate average filter
+            Dim Band4Average As Single 'used to integrate average filter
+            Dim Band2Average As Single 'used to integrate average filter
             Dim RefNumerator As Single 'used to integrate average filter
             Dim RefDenominator As Single 'used to integrate average filter
-            Dim ExperimentalAverage As Single 'used to integrate average filter
+            Dim Band1Average As Single 'used to integrate average filter
 
             ' Each index below sets gStartSPCNum to its own chart slot, so ShowIndexChart writes
             ' only that slot. The Finally block puts the saved value back, even when a calculation
@@ -122,16 +122,16 @@ Module GraphUtils
                 FunctionName = "Experimental Index"
                 gExperimentalValid = -1
 
-                tResult5 = Integrate(gIndexVal.Band1 - 1, ExperimentalAverage, SPCToView)
-                tResult6 = Integrate(gIndexVal.Band2 - 1, DiagnosticAverage, SPCToView)
-                tResult11 = Integrate(gIndexVal.Band3 - 1, NDF, SPCToView)
-                tResult12 = Integrate(gIndexVal.Band4 - 1, Z, SPCToView)
+                tResult5 = Integrate(gIndexVal.Band1 - 1, Band1Average, SPCToView)
+                tResult6 = Integrate(gIndexVal.Band2 - 1, Band2Average, SPCToView)
+                tResult11 = Integrate(gIndexVal.Band3 - 1, Band3Average, SPCToView)
+                tResult12 = Integrate(gIndexVal.Band4 - 1, Band4Average, SPCToView)
 
                 If gUseAverage(gkExperimentalIndex) Then
-                    tResult1 = ExperimentalAverage
-                    tResult2 = DiagnosticAverage
-                    tResult3 = NDF
-                    tResult4 = Z
+                    tResult1 = Band1Average
+                    tResult2 = Band2Average
+                    tResult3 = Band3Average
+                    tResult4 = Band4Average
                 Else
                     tResult1 = tResult5
                     tResult2 = tResult6

@@ -101,13 +101,13 @@ Module MATHUTIL
     ''' Reads the hex digits of the value as decimal digits, so 37 (hex 25) gives 25. This holds
     ''' only while the low hex digit is 0-9; 31 (hex 1F) also gives 25.
     ''' </summary>
-    Public Function DecToHex(ByRef Decimal_Renamed As Object) As Short
+    Public Function DecToHex(ByRef aDecimal As Object) As Short
         Dim Hex_0 As Short
         Dim Hex_1 As Short
         Dim Hex_2 As Short
 
-        Hex_2 = Int(Decimal_Renamed / 16)
-        Hex_1 = Decimal_Renamed - Hex_2 * 16
+        Hex_2 = Int(aDecimal / 16)
+        Hex_1 = aDecimal - Hex_2 * 16
         Hex_0 = Hex_2 * 10 + Hex_1
         DecToHex = Hex_0
     End Function
