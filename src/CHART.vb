@@ -684,7 +684,7 @@ Module CHART
                 gUpperEle = CShort(gSpectra(aSPCNum).NumPoints - 1)
             End If
 
-            Dim idltaele As Short = CShort(gUpperEle - gLowerEle)
+            Dim idltaele As Short = gUpperEle - gLowerEle
             If lSpread > 100000.0! Then lSpread = 100000.0!
 
             '   find best interval for 20 ticks
